@@ -41,6 +41,8 @@ Public Class ReportConfig_New
         Text = ConfigurazioniSoftware.DescrizioniInLingua(48) & " - " & ReportName
 
         If TipoDiStampa = valTipoDiStampa.StampaDiretta Then
+            ' Nothing that recreates the handle here (ShowInTaskbar, Opacity): Mono then raises
+            ' Load again and the sheets print twice.
             Stampa()
             Close()
             Exit Sub

@@ -2279,6 +2279,8 @@ Public Class Anagrafica
                 ' which is still filled at this point.
                 GestioneDipendenti.dtArchivio.Rows.Remove(RowDipendente)
                 GestioneDipendenti.SaveTable()
+                ' Rebound so that navigation no longer lands on the deleted code.
+                cmbDipendentiMuovi.DataSource = GestioneDipendenti.Load("")
                 Dim CodiceDipendente As Integer = Integer.Parse(txtCodice.Text)
                 GestioneDipendenti.OreStandard_DeleteByParameter(CodiceDipendente, -1)
                 GestioneDipendenti.DeleteOrariResidui(CodiceDipendente)

@@ -34,13 +34,26 @@ Public Module Ambiente
             Pronto.WaitOne()
         End If
         Dim Errore As Exception = Nothing
-        Host.Invoke(New Action(Sub()
-                                   Try
-                                       Azione()
-                                   Catch ex As Exception
-                                       Errore = ex
-                                   End Try
-                               End Sub))
+        Dim Finito As New ManualResetEvent(False)
+        Host.BeginInvoke(New Action(Sub()
+                                        Try
+                                            Azione()
+                                        Catch ex As Exception
+                                            Errore = ex
+                                        End Try
+                                        Finito.Set()
+                                    End Sub))
+        ' A dialog that nobody answers would wait for ever: after a minute every form is closed.
+        If Not Finito.WaitOne(60000) Then
+            Errore = New TimeoutException("a dialog was left open")
+            Do
+                Host.BeginInvoke(New Action(Sub()
+                                                For Each Aperta As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot Host AndAlso f.Visible).ToList
+                                                    Aperta.Close()
+                                                Next
+                                            End Sub))
+            Loop Until Finito.WaitOne(1000)
+        End If
         If Errore Is Nothing Then Errore = ErroreDialogo
         ErroreDialogo = Nothing
         SyncLock Risposte
@@ -135,7 +148,8 @@ Public Module Ambiente
         Try
             Return Oggetto.GetType.GetMethod(Nome, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Oggetto, Argomenti)
         Catch ex As TargetInvocationException
-            Throw ex.InnerException
+            Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+            Return Nothing
         End Try
     End Function
 End Module
@@ -216,5 +230,60 @@ Public Module Azioni
             If TypeOf Visibili(i) Is Configurazioni.MyPanel Then Elenco.AddRange(Sovrapposti(Visibili(i)))
         Next
         Return Elenco
+    End Function
+End Module
+
+''' <summary>
+''' Typing into the register's fields as a user does: the field gets the focus, takes the text,
+''' and the form sees the key press.
+''' </summary>
+Public Module Digitazione
+
+    Public Sub Scrivi(ByVal Modulo As Form, ByVal NomeCampo As String, ByVal Testo As String)
+        Dim Campo As Control = Leggi(Of Control)(Modulo, NomeCampo)
+        Chiama(Campo, "OnEnter", EventArgs.Empty)
+        Campo.Text = Testo
+        Chiama(Modulo, "OnKeyPress", New KeyPressEventArgs("x"c))
+    End Sub
+
+    Public Function Testo(ByVal Modulo As Form, ByVal NomeCampo As String) As String
+        Return Leggi(Of Control)(Modulo, NomeCampo).Text
+    End Function
+
+    ''' <summary>
+    ''' A new employee typed in and saved; returns its code.
+    ''' </summary>
+    Public Function Inserisci(ByVal Modulo As Form, ByVal Cognome As String, ByVal Nome As String, ByVal TipoAssunzione As Integer, ParamArray Campi() As String) As String
+        Premi(Modulo, "NUOVO")
+        Scrivi(Modulo, "txtCognome", Cognome)
+        Scrivi(Modulo, "txtNome", Nome)
+        Leggi(Of ComboBox)(Modulo, "cmbTipoAssunzione").SelectedValue = TipoAssunzione
+        For i As Integer = 0 To Campi.Length - 2 Step 2
+            Scrivi(Modulo, Campi(i), Campi(i + 1))
+        Next
+        Premi(Modulo, "SALVA")
+        Return Testo(Modulo, "txtCodice")
+    End Function
+End Module
+
+Public Module Dialoghi
+
+    ''' <summary>
+    ''' Clicks the dialog's button that shows the text.
+    ''' </summary>
+    Public Sub Clicca(ByVal Dialogo As Control, ByVal TestoBottone As String)
+        Dim Bottone As Button = Tutti(Dialogo).OfType(Of Button).First(Function(b) b.Text = TestoBottone)
+        Bottone.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Confirms a dialog with its Conferma button.
+    ''' </summary>
+    Public Sub Conferma(ByVal Dialogo As Form)
+        Clicca(Dialogo, "Conferma")
+    End Sub
+
+    Public Function Tutti(ByVal Contenitore As Control) As IEnumerable(Of Control)
+        Return Contenitore.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Tutti(c)))
     End Function
 End Module
