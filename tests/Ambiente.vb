@@ -20,6 +20,7 @@ Public Module Ambiente
     ''' Runs the action on the UI thread and waits for it; its exception is thrown here.
     ''' </summary>
     Public Sub SuUi(ByVal Azione As Action)
+        Messaggi.Clear()
         If Host Is Nothing Then
             Dim Pronto As New ManualResetEvent(False)
             Dim Filo As New Thread(Sub()

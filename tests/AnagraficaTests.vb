@@ -90,4 +90,106 @@ Public Class AnagraficaTests
                  Assert.Equal(Fine.NoDataValue, Fine.Text)
              End Sub)
     End Sub
+
+    ''' <summary>
+    ''' An archive of three employees, written through the register.
+    ''' </summary>
+    Private Shared Function ArchivioDiTre() As String
+        Dim Cartella As String = NuovaCartellaDati()
+        SuUi(Sub()
+                 Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
+                 Inserisci(Modulo, "Rossi", "Mario", 0, "cmbQualifica", "Operaio", "cmbContrattoDescrizione", "Metalmeccanico", "cmbSquadra", "Alfa")
+                 Inserisci(Modulo, "Bianchi", "Anna", 1)
+                 Inserisci(Modulo, "Verdi", "Luca", 2)
+                 Modulo.Close()
+             End Sub)
+        Return Cartella
+    End Function
+
+    <Fact>
+    Public Sub Ricerca_FiltraEScegliePerInvioDoppioClicEOK()
+        Dim Cartella As String = ArchivioDiTre()
+        SuUi(Sub()
+                 Quando(Of Ricerca.Dipendenti)(Sub(Dialogo)
+                                                   Leggi(Of TextBox)(Dialogo, "txtTrova").Text = "BIA"
+                                                   Assert.Equal(1, Leggi(Of ListView)(Dialogo, "lstDipendenti").Items.Count)
+                                                   Chiama(Dialogo, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                                               End Sub)
+                 Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
+                 Assert.Equal("Bianchi", Testo(Modulo, "txtCognome"))
+                 Assert.Equal("2", Testo(Modulo, "txtCodice"))
+                 ' The suggestions hold the saved values after the restart.
+                 Assert.Contains("Metalmeccanico", Leggi(Of ComboBox)(Modulo, "cmbContrattoDescrizione").Items.Cast(Of String))
+                 Assert.Contains("Alfa", Leggi(Of ComboBox)(Modulo, "cmbSquadra").Items.Cast(Of String))
+                 Assert.Contains("Operaio", Leggi(Of ComboBox)(Modulo, "cmbQualifica").Items.Cast(Of String))
+
+                 Quando(Of Ricerca.Dipendenti)(Sub(Dialogo)
+                                                   Leggi(Of TextBox)(Dialogo, "txtTrova").Text = "luca"
+                                                   Chiama(Leggi(Of ListView)(Dialogo, "lstDipendenti"), "OnDoubleClick", EventArgs.Empty)
+                                               End Sub)
+                 Premi(Modulo, "TROVA")
+                 Assert.Equal("Verdi", Testo(Modulo, "txtCognome"))
+                 Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
+                 Tasto(Modulo, Keys.F6)
+                 Assert.Equal("Bianchi", Testo(Modulo, "txtCognome"))
+                 ' Annulla closes the register.
+                 Quando(Of Ricerca.Dipendenti)(Sub(Dialogo) Clicca(Dialogo, "Annulla"))
+                 Premi(Modulo, "TROVA")
+                 Assert.True(Modulo.IsDisposed)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Modifiche_ChiedonoPrimaDiLasciareIlRecordEITastiFannoIlLavoroDeiBottoni()
+        Dim Cartella As String = ArchivioDiTre()
+        SuUi(Sub()
+                 Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
+                 Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
+                 Scrivi(Modulo, "txtCognome", "Bianchini")
+                 For Each Azione As Action In New Action() {
+                         Sub() Premi(Modulo, "NUOVO"),
+                         Sub() Premi(Modulo, "SUCCESSIVO"),
+                         Sub() Premi(Modulo, "TROVA"),
+                         Sub() Modulo.Close()}
+                     Rispondi(DialogResult.No)
+                     Azione()
+                     Assert.Equal("Bianchini", Testo(Modulo, "txtCognome"))
+                     Assert.False(Modulo.IsDisposed)
+                 Next
+                 Assert.Equal(4, Messaggi.Where(Function(m) m.StartsWith("Modifiche non salvate")).Count)
+
+                 Tasto(Modulo, Keys.F4)
+                 Assert.Equal("Bianchi", Testo(Modulo, "txtCognome"))
+                 Scrivi(Modulo, "txtNome", "Annalisa")
+                 Tasto(Modulo, Keys.F3)
+                 Assert.Equal("Annalisa", Leggi(Of Configurazioni.Dipendenti)(Modulo, "GestioneDipendenti").GetDipendenteRow(2)("Nome"))
+                 Tasto(Modulo, Keys.F2)
+                 Assert.Equal(String.Empty, Testo(Modulo, "txtCodice"))
+                 Assert.Equal(String.Empty, Testo(Modulo, "txtNome"))
+                 Premi(Modulo, "ULTIMO")
+                 Rispondi(DialogResult.Yes)
+                 Tasto(Modulo, Keys.F8)
+                 Assert.Contains("Verdi Luca", Messaggi.Last)
+                 Assert.Null(Leggi(Of Configurazioni.Dipendenti)(Modulo, "GestioneDipendenti").GetDipendenteRow(3))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Archivio_NumeroLiberoDoppioniOrdineERilettura()
+        Dim Cartella As String = ArchivioDiTre()
+        Dim Archivio As New Configurazioni.Dipendenti With {.ConfigurazioniSoftware = New Configurazioni.ConfigurazioniSoftware(Cartella)}
+        Assert.Equal(3, Archivio.dtArchivio.Rows.Count)
+        Archivio.GetDipendenteRow(2)("Codice") = 7
+        Assert.Equal(8, Archivio.GetFreeNumber)
+        Assert.Equal(1, Archivio.GetDipendente_ByCognomeNome(" ROSSI ", "mario").Codice)
+        Assert.Equal(0, Archivio.GetDipendente_ByCognomeNome("Rossi", "Luca").Codice)
+        Assert.Equal({"Bianchi", "Rossi", "Verdi"}, Archivio.Load("Cognome").Select(Function(d) d.Cognome))
+        Assert.Equal({"Verdi", "Bianchi", "Rossi"}, Archivio.Load("TipoAssunzione DESC, Cognome").Select(Function(d) d.Cognome))
+        Assert.Equal({1, 7, 3}, Archivio.Load("").Select(Function(d) d.Codice))
+        Archivio.SaveTable()
+        Dim Riletto As New Configurazioni.Dipendenti With {.ConfigurazioniSoftware = New Configurazioni.ConfigurazioniSoftware(Cartella)}
+        Assert.Equal("Bianchi Anna", Riletto.GetDipendenteRow(7)("Cognome") & " " & Riletto.GetDipendenteRow(7)("Nome"))
+        Assert.Equal(GetType(Date), Riletto.dtArchivio.Columns("DataAssunzione").DataType)
+        Assert.Equal(0, New Configurazioni.Dipendenti With {.ConfigurazioniSoftware = New Configurazioni.ConfigurazioniSoftware(NuovaCartellaDati())}.dtArchivio.Rows.Count)
+    End Sub
 End Class
