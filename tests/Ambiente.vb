@@ -101,12 +101,15 @@ Public Module Ambiente
             If Modulo Is Nothing Then Return
             Risposte.Dequeue()
         End SyncLock
-        Try
-            Prossima.Value.Invoke(Modulo)
-        Catch ex As Exception
-            If ErroreDialogo Is Nothing Then ErroreDialogo = ex
-            Modulo.Close()
-        End Try
+        ' Run after the tick, so that a dialog the action opens finds the timer free.
+        Host.BeginInvoke(New Action(Sub()
+                                        Try
+                                            Prossima.Value.Invoke(Modulo)
+                                        Catch ex As Exception
+                                            If ErroreDialogo Is Nothing Then ErroreDialogo = ex
+                                            Modulo.Close()
+                                        End Try
+                                    End Sub))
     End Sub
 
     ''' <summary>

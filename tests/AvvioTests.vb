@@ -68,10 +68,21 @@ Public Class AvvioTests
                  Assert.True(Leggi(Of Control)(Modulo, "PanelRow2").Top >= Leggi(Of Control)(Modulo, "PanelRow1").Bottom)
 
                  ' Each dialog opens from its button, laid out.
-                 Quando(Of OrariResidui)(AddressOf Disposto)
+                 Quando(Of OrariResidui)(Sub(Dialogo)
+                                             Quando(Of OrarioResiduoGestione)(AddressOf Disposto)
+                                             Clicca(Dialogo, "Nuovo")
+                                             Disposto(Dialogo)
+                                         End Sub)
                  Clic(Leggi(Of Button)(Modulo, "btnOreResidui"))
-                 Quando(Of CostiRicavi)(AddressOf Disposto)
+                 Quando(Of CostiRicavi)(Sub(Dialogo)
+                                            Quando(Of CostoRicavoGestione)(AddressOf Disposto)
+                                            Clicca(Dialogo, "Nuovo")
+                                            Disposto(Dialogo)
+                                        End Sub)
                  Clic(Leggi(Of Button)(Modulo, "btnOreImporti"))
+                 Inserisci(Modulo, "Rossi", "Mario", 0)
+                 Quando(Of StampaParametri)(AddressOf Disposto)
+                 Premi(Modulo, "WORD")
              End Sub)
     End Sub
 
