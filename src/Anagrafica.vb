@@ -1773,10 +1773,11 @@ Public Class Anagrafica
     End Sub
 
     ''' <summary>
-    ''' Clears only the displayed picture; txtFoto keeps its file name.
+    ''' Clears the displayed picture and the stored file name, so SALVA removes the photo.
     ''' </summary>
     Private Sub btnNoFoto_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNoFoto.Click
         picFoto.Image = Nothing
+        txtFoto.Text = String.Empty
         bModifica = True
     End Sub
 
@@ -2290,6 +2291,7 @@ Public Class Anagrafica
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
                 picFoto.Image = Nothing
+                AllegatiList.Clear()
                 bModifica = False
                 Me.Cursor = Cursors.Default
                 ' After deletion the form moves to the first employee; with an empty archive PRIMO

@@ -287,3 +287,28 @@ Public Module Dialoghi
         Return Contenitore.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Tutti(c)))
     End Function
 End Module
+
+''' <summary>
+''' Mono's file dialogs are forms of the internal type DialogForm: a name box (the plain
+''' ComboBox) and the Open button (AcceptButton). They are answered by a timer of their own, so
+''' a file dialog opened from a dialog that Quando is answering gets its answer too.
+''' </summary>
+Public Module DialoghiFile
+
+    ''' <summary>
+    ''' The next file dialog that shows gets these full paths in its name box (quoted when
+    ''' several) and is confirmed with its Open button.
+    ''' </summary>
+    Public Sub ScegliFile(ByVal ParamArray Percorsi() As String)
+        Dim Orologio As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler Orologio.Tick, Sub()
+                                      Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
+                                      If Dialogo Is Nothing Then Return
+                                      Orologio.Dispose()
+                                      Dialogo.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text =
+                                          If(Percorsi.Length = 1, Percorsi(0), String.Join(" ", Percorsi.Select(Function(p) """" & p & """")))
+                                      DirectCast(Dialogo.AcceptButton, Button).PerformClick()
+                                  End Sub
+        Orologio.Start()
+    End Sub
+End Module
