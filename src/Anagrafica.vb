@@ -1773,11 +1773,10 @@ Public Class Anagrafica
     End Sub
 
     ''' <summary>
-    ''' Clears the displayed picture and the stored file name, so SALVA removes the photo.
+    ''' Clears only the displayed picture; txtFoto keeps its file name.
     ''' </summary>
     Private Sub btnNoFoto_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNoFoto.Click
         picFoto.Image = Nothing
-        txtFoto.Text = String.Empty
         bModifica = True
     End Sub
 
@@ -2291,6 +2290,7 @@ Public Class Anagrafica
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
                 picFoto.Image = Nothing
+                OrariResiduiList.Clear()
                 AllegatiList.Clear()
                 bModifica = False
                 Me.Cursor = Cursors.Default

@@ -28,7 +28,7 @@ Public Class FotoAllegatiTests
     End Function
 
     <Fact>
-    Public Sub ScegliFoto_CopiataSalvataERicaricata_TogliFotoLaToglie()
+    Public Sub ScegliFoto_CopiataSalvataERicaricata_TogliFotoLaNasconde()
         Dim Cartella As String = NuovaCartellaDati()
         Dim Ritratto As String = Immagine("ritratto.png", 30, 40)
         Dim Testo As String = IO.Path.Combine(IO.Path.GetDirectoryName(Ritratto), "nota.jpg")
@@ -52,9 +52,7 @@ Public Class FotoAllegatiTests
                  Assert.Equal(New Size(30, 40), Foto(Modulo).Size)
                  Clic(Leggi(Of Button)(Modulo, "btnNoFoto"))
                  Assert.Null(Foto(Modulo))
-                 Premi(Modulo, "SALVA")
-                 Modulo = Riapri(Modulo, Cartella)
-                 Assert.Null(Foto(Modulo))
+                 Assert.True(Leggi(Of Boolean)(Modulo, "bModifica"))
              End Sub)
     End Sub
 

@@ -15,6 +15,8 @@ Public Class StampaTests
     ''' notes.
     ''' </summary>
     Private Function TreDipendenti(ByVal Cartella As String, Optional ByVal Indirizzo As String = "Via Roma 1") As Anagrafica
+        ' The red photo is the scanner's only source.
+        IO.Directory.Delete(IO.Path.Combine(Cartella, "Scanner"), True)
         IO.Directory.CreateDirectory(IO.Path.Combine(Cartella, "Scanner"))
         Using Foto As New Bitmap(90, 120)
             Using g As Graphics = Graphics.FromImage(Foto)
