@@ -1616,7 +1616,7 @@ Public Class Anagrafica
     End Sub
     ''' <summary>
     ''' Delete-button click on the reminders grid. The row is highlighted while the question is
-    ''' shown, the delete column is set only on Yes, and UpdateData commits the row. bModifica is
+    ''' shown, the Elimina flag is set only on Yes, and UpdateData commits the row. bModifica is
     ''' set after any click on a non-empty grid, confirmed or not.
     ''' </summary>
     Private Sub gridScadenze_ButtonClick(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
@@ -1627,7 +1627,7 @@ Public Class Anagrafica
                     .MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.HighlightRow
 
                     If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.EliminaRigaGrid), String.Empty, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
-                        gridScadenze_colDeleteRow.Value = True
+                        gridScadenze_colElimina.Value = True
                     End If
                     .MarqueeStyle = marqueeOld
 
