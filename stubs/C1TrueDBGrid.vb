@@ -61,6 +61,7 @@ Namespace C1.Win.C1TrueDBGrid
             AddHandler Grid.CellFormatting, AddressOf Grid_CellFormatting
             AddHandler Grid.CellClick, AddressOf Grid_CellClick
             AddHandler Grid.CellValidating, AddressOf Grid_CellValidating
+            AddHandler Grid.CellValueChanged, AddressOf Grid_CellValueChanged
             AddHandler Grid.DataError, Sub(s, e) e.ThrowException = False
         End Sub
 
@@ -214,7 +215,7 @@ Namespace C1.Win.C1TrueDBGrid
             ElseIf c.ValueItems.Values.Any(Function(v) TypeOf v.DisplayValue Is Image) Then
                 col = New DataGridViewImageColumn With {.DataPropertyName = c.DataField, .ReadOnly = True}
             Else
-                Dim t As New DataGridViewTextBoxColumn With {.DataPropertyName = c.DataField}
+                Dim t As New DataGridViewTextBoxColumn With {.DataPropertyName = c.DataField, .CellTemplate = New TextCell}
                 If c.DataWidth > 0 Then t.MaxInputLength = c.DataWidth
                 col = t
             End If
@@ -231,6 +232,19 @@ Namespace C1.Win.C1TrueDBGrid
             End Select
             Return col
         End Function
+
+        ''' <summary>
+        ''' A text cell whose emptied text stores a null value. (Mono's grid hands "" to the number or
+        ''' date converter, which fails, and keeps the cell in edit: the user could not leave it.)
+        ''' </summary>
+        Private Class TextCell
+            Inherits DataGridViewTextBoxCell
+
+            Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+                If ValueType IsNot GetType(String) AndAlso TypeOf formattedValue Is String AndAlso String.IsNullOrWhiteSpace(CStr(formattedValue)) Then Return DBNull.Value
+                Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+            End Function
+        End Class
 
         Private Shared Function DisplayOf(col As DataGridViewColumn) As C1DisplayColumn
             Return TryCast(col.Tag, C1DisplayColumn)
@@ -300,6 +314,17 @@ Namespace C1.Win.C1TrueDBGrid
                                      SyncPending()
                                  End Sub
             If Grid.IsHandleCreated Then Grid.BeginInvoke(tidy) Else tidy()
+        End Sub
+
+        ''' <summary>
+        ''' A value typed into the blank row makes it a record, with a new blank row below it, as in
+        ''' the C1 grid: the user can go on to the next record without leaving the grid.
+        ''' </summary>
+        Private Sub Grid_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
+            If e.RowIndex < 0 OrElse Not IsPendingRow(e.RowIndex) OrElse IsBlank(_pending.Row) Then Return
+            Dim row As DataRowView = _pending
+            Dim commit As Action = Sub() If row.IsNew Then row.EndEdit()
+            If Grid.IsHandleCreated Then Grid.BeginInvoke(commit) Else commit()
         End Sub
 
 #End Region
