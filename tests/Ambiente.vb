@@ -287,3 +287,24 @@ Public Module Dialoghi
         Return Contenitore.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Tutti(c)))
     End Function
 End Module
+
+''' <summary>
+''' Dialogs that open further dialogs. Mono's timer does not tick again inside its own handler, so
+''' the action runs once the handler that found the form has returned; its failure is thrown here,
+''' after Apri returns.
+''' </summary>
+Public Module DialoghiAnnidati
+    Public Sub Dialogo(Of T As Form)(ByVal Apri As Action, ByVal Azione As Action(Of T))
+        Dim Errore As Exception = Nothing
+        Quando(Of T)(Sub(f) f.BeginInvoke(New Action(Sub()
+                                                        Try
+                                                            Azione(f)
+                                                        Catch ex As Exception
+                                                            Errore = ex
+                                                            f.Close()
+                                                        End Try
+                                                    End Sub)))
+        Apri()
+        If Errore IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Errore).Throw()
+    End Sub
+End Module
