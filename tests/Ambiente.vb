@@ -305,9 +305,13 @@ Public Module DialoghiFile
     ''' </summary>
     Public Sub ScegliFile(ByVal ParamArray Percorsi() As String)
         Dim Orologio As New Windows.Forms.Timer With {.Interval = 50}
+        Dim Visto As Integer = 0
         AddHandler Orologio.Tick, Sub()
                                       Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
                                       If Dialogo Is Nothing Then Return
+                                      ' Closed while Mono still makes the folder's thumbnails, the dialog deadlocks: wait for them.
+                                      Visto += 1
+                                      If Visto < 10 Then Return
                                       Orologio.Dispose()
                                       Dialogo.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text =
                                           If(Percorsi.Length = 1, Percorsi(0), String.Join(" ", Percorsi.Select(Function(p) """" & p & """")))
