@@ -260,13 +260,16 @@ Public Class ConfigurazioniSoftware
     End Function
 
     ''' <summary>
-    ''' Clears every bound field: dates to today, bound combos to their first item.
+    ''' Clears every bound field: dates to today, bound combos to their first item. A bound combo
+    ''' passes through no selection, so its form sees the selection change even when the first
+    ''' item was already selected.
     ''' </summary>
     Public Sub AzzeraForm(ByVal Form As Control)
         For Each Campo As Control In Campi(Form)
             If TypeOf Campo Is MyDateBox Then
                 DirectCast(Campo, MyDateBox).Value = Date.Today
             ElseIf ComboLegata(Campo) Then
+                DirectCast(Campo, ComboBox).SelectedIndex = -1
                 DirectCast(Campo, ComboBox).SelectedIndex = If(DirectCast(Campo, ComboBox).Items.Count > 0, 0, -1)
             Else
                 Campo.Text = String.Empty

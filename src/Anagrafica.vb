@@ -1773,10 +1773,11 @@ Public Class Anagrafica
     End Sub
 
     ''' <summary>
-    ''' Clears only the displayed picture; txtFoto keeps its file name.
+    ''' Clears the displayed picture and the stored file name, so that SALVA saves no photo.
     ''' </summary>
     Private Sub btnNoFoto_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNoFoto.Click
         picFoto.Image = Nothing
+        txtFoto.Text = String.Empty
         bModifica = True
     End Sub
 
@@ -2249,12 +2250,14 @@ Public Class Anagrafica
 
             Case "ABBANDONA"
                 Me.Cursor = Cursors.WaitCursor
-                ' With a code, the form is refilled from RowDipendente and attachments are
-                ' reloaded, discarding edits; with none, the form is cleared as for a new record.
+                ' With a code, the form is refilled from RowDipendente with its photo and
+                ' attachments are reloaded, discarding edits; with none, the form is cleared as
+                ' for a new record.
                 If txtCodice.Text.Length > 0 Then
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     picFoto.Image = Nothing
                     ConfigurazioniSoftware.RiempiForm(Me, RowDipendente)
+                    If (txtFoto.Text.Trim.Length > 0) AndAlso FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text) Then picFoto.Image = System.Drawing.Image.FromFile(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text)
                     If txtCodice.Text.Length > 0 Then
                         AllegatiList = GestioneDipendenti.LoadAllegati(Integer.Parse(txtCodice.Text))
                     End If
@@ -2386,10 +2389,10 @@ Public Class Anagrafica
 
             Case "TROVA"
                 If bModifica AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(107) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(108), ConfigurazioniSoftware.DescrizioniInLingua.Item(109), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
-                ' RicercaDipendente handles the selection; bModifica is cleared afterwards
-                ' whatever the dialog returned.
-                RicercaDipendente()
+                ' The edits are given up before RicercaDipendente handles the selection, so a
+                ' cancelled search closes the form without asking again.
                 bModifica = False
+                RicercaDipendente()
 
             Case "ALLEGATI"
                 ' Attachments dialog. It receives the current list, and only when the user

@@ -91,6 +91,25 @@ Public Class AnagraficaTests
              End Sub)
     End Sub
 
+    <Fact>
+    Public Sub TipoAssunzione_OgniTipoMostraISuoiCampi_AncheDopoLAvvio()
+        Dim Cartella As String = NuovaCartellaDati()
+        Dim Visibili As Func(Of Form, String) = Function(Modulo) String.Join(" ", {"txtMatricola", "txtLivello", "cmbQualifica", "txtAutorizzazioneSubAppalto", "txtGeneralitaCommittente"}.Where(Function(Campo) Leggi(Of Control)(Modulo, Campo).Visible))
+        SuUi(Sub()
+                 Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
+                 Assert.Equal("txtMatricola txtLivello cmbQualifica", Visibili(Modulo))
+                 For Each Tipo As Integer In {1, 2, 3}
+                     Leggi(Of ComboBox)(Modulo, "cmbTipoAssunzione").SelectedValue = Tipo
+                     Assert.Equal({"txtAutorizzazioneSubAppalto", "txtMatricola", "txtGeneralitaCommittente"}(Tipo - 1), Visibili(Modulo))
+                 Next
+                 Inserisci(Modulo, "Rossi", "Mario", 0)
+                 Modulo.Close()
+                 Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
+                 Modulo = ApriAnagrafica(Cartella)
+                 Assert.Equal("txtMatricola txtLivello cmbQualifica", Visibili(Modulo))
+             End Sub)
+    End Sub
+
     ''' <summary>
     ''' An archive of three employees, written through the register.
     ''' </summary>
@@ -132,7 +151,9 @@ Public Class AnagraficaTests
                  Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
                  Tasto(Modulo, Keys.F6)
                  Assert.Equal("Bianchi", Testo(Modulo, "txtCognome"))
-                 ' Annulla closes the register.
+                 ' After Yes to losing the edits, Annulla closes the register without asking again.
+                 Scrivi(Modulo, "txtCognome", "Bianchini")
+                 Rispondi(DialogResult.Yes)
                  Quando(Of Ricerca.Dipendenti)(Sub(Dialogo) Clicca(Dialogo, "Annulla"))
                  Premi(Modulo, "TROVA")
                  Assert.True(Modulo.IsDisposed)

@@ -28,7 +28,7 @@ Public Class FotoAllegatiTests
     End Function
 
     <Fact>
-    Public Sub ScegliFoto_CopiataSalvataERicaricata_TogliFotoLaNasconde()
+    Public Sub ScegliFoto_CopiataSalvataERicaricata_TogliFotoLaToglieDalRecord()
         Dim Cartella As String = NuovaCartellaDati()
         Dim Ritratto As String = Immagine("ritratto.png", 30, 40)
         Dim Testo As String = IO.Path.Combine(IO.Path.GetDirectoryName(Ritratto), "nota.jpg")
@@ -49,10 +49,13 @@ Public Class FotoAllegatiTests
                  Assert.False(IO.File.Exists(IO.Path.Combine(Cartella, "Foto", "nota.jpg")))
 
                  Modulo = Riapri(Modulo, Cartella)
+                 Premi(Modulo, "ABBANDONA")
                  Assert.Equal(New Size(30, 40), Foto(Modulo).Size)
                  Clic(Leggi(Of Button)(Modulo, "btnNoFoto"))
                  Assert.Null(Foto(Modulo))
                  Assert.True(Leggi(Of Boolean)(Modulo, "bModifica"))
+                 Premi(Modulo, "SALVA")
+                 Assert.Null(Foto(Riapri(Modulo, Cartella)))
              End Sub)
     End Sub
 
