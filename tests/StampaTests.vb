@@ -109,7 +109,8 @@ Public Class StampaTests
     <Fact>
     Public Sub Stampa_FogliSullaStampantePredefinitaSenzaAnteprima()
         Dim Cartella As String = NuovaCartellaDati()
-        Dim Prima As String() = PdfPresenti()
+        ' CUPS-PDF names the file after the job's title, so a file of an earlier run is written again.
+        Dim Inizio As Date = Date.Now.AddSeconds(-1)
         SuUi(Sub()
                  Dim Modulo As Anagrafica = TreDipendenti(Cartella)
                  ' A preview would stay open and fail the test after a minute.
@@ -119,7 +120,7 @@ Public Class StampaTests
         ' Our PDF: a new one holding our employees; CUPS-PDF may take a while.
         Dim Testo As String = String.Empty
         For i As Integer = 1 To 120
-            Testo = PdfPresenti.Except(Prima).Select(Function(f) Comando("pdftotext", "-q """ & f & """ -")).FirstOrDefault(Function(t) t.Contains("Patente C"))
+            Testo = PdfPresenti.Where(Function(f) IO.File.GetLastWriteTime(f) >= Inizio).Select(Function(f) Comando("pdftotext", "-q """ & f & """ -")).FirstOrDefault(Function(t) t.Contains("Patente C"))
             If Testo IsNot Nothing Then Exit For
             Threading.Thread.Sleep(500)
         Next
