@@ -125,10 +125,13 @@ End Class
 ''' <summary>
 ''' Text box for numbers: only digits (and the decimal separator when decimals are allowed) can be
 ''' typed, and the text stays plain, without thousands separators, since the forms parse it.
+''' Definisci_Limiti keeps the number from Minimo to Massimo, with at most Decimali decimals.
 ''' </summary>
 Public Class MyNumericBox
     Inherits MyTextBox
 
+    Private Massimo As Double = Double.MaxValue
+    Private Minimo As Double
     Private Decimali As Integer
 
     Public Sub New()
@@ -136,6 +139,8 @@ Public Class MyNumericBox
     End Sub
 
     Public Sub Definisci_Limiti(ByVal Massimo As Double, ByVal Minimo As Double, ByVal Decimali As Integer)
+        Me.Massimo = Massimo
+        Me.Minimo = Minimo
         Me.Decimali = Decimali
         Definisci_MaxLenght(Math.Truncate(Massimo).ToString.Length + If(Decimali > 0, Decimali + 1, 0))
     End Sub
@@ -145,8 +150,28 @@ Public Class MyNumericBox
         MyBase.OnKeyPress(e)
     End Sub
 
+    ''' <summary>
+    ''' A number out of the limits gives way to the text the box had when it got the focus, as a
+    ''' refused grid cell keeps its old value.
+    ''' </summary>
+    Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs)
+        If Not EntroLimiti(Text, Massimo, Minimo, Decimali) AndAlso MyObjDefinition.objActiveControl IsNot Nothing AndAlso MyObjDefinition.objActiveControl.Oggetto Is Me Then Text = MyObjDefinition.objActiveControl.OldValue
+        MyBase.OnValidating(e)
+    End Sub
+
     Friend Shared Function CarattereNumerico(ByVal c As Char, ByVal Decimali As Integer) As Boolean
         Return Char.IsDigit(c) OrElse Char.IsControl(c) OrElse (Decimali > 0 AndAlso c.ToString = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+    End Function
+
+    ''' <summary>
+    ''' True when the text is empty, or a number from Minimo to Massimo with at most Decimali decimals.
+    ''' </summary>
+    Friend Shared Function EntroLimiti(ByVal Testo As String, ByVal Massimo As Double, ByVal Minimo As Double, ByVal Decimali As Integer) As Boolean
+        If String.IsNullOrEmpty(Testo) Then Return True
+        Dim Valore As Double
+        If Not Double.TryParse(Testo, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.CurrentCulture, Valore) Then Return False
+        Dim Separatore As Integer = Testo.IndexOf(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+        Return Valore >= Minimo AndAlso Valore <= Massimo AndAlso (Separatore < 0 OrElse Testo.Length - Separatore - 1 <= Decimali)
     End Function
 End Class
 

@@ -22,8 +22,6 @@ Public Class MyDataGrid
     Public Sub New()
         RowHeight = 18
         RecordSelectorWidth = 20
-        Grid.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-        Grid.ColumnHeadersHeight = 18
     End Sub
 
     ''' <summary>
@@ -31,11 +29,33 @@ Public Class MyDataGrid
     ''' is no row or the answer is No.
     ''' </summary>
     Public Function DeleteRow(ByVal Chiedi As Boolean) As Boolean
-        If Grid.CurrentRow Is Nothing OrElse Not TypeOf Grid.CurrentRow.DataBoundItem Is DataRowView Then Return False
+        If Row < 0 OrElse Row >= RowCount Then Return False
         If Chiedi AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.EliminaRigaGrid), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then Return False
-        DirectCast(Grid.CurrentRow.DataBoundItem, DataRowView).Delete()
+        Delete()
         Return True
     End Function
+
+    ''' <summary>
+    ''' In a number column only digits, and the decimal separator when decimals are allowed, can be typed.
+    ''' </summary>
+    Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
+        Dim Colonna As MyDataGridNumericColumn = If(Col >= 0 AndAlso Col < Columns.Count, TryCast(Columns(Col), MyDataGridNumericColumn), Nothing)
+        If Colonna IsNot Nothing Then e.Handled = Not MyNumericBox.CarattereNumerico(e.KeyChar, Colonna.Decimali)
+        MyBase.OnKeyPress(e)
+    End Sub
+
+    ''' <summary>
+    ''' A number column takes only a number within its limits: any other value is refused, the old
+    ''' one stays, and the form does not see the update.
+    ''' </summary>
+    Protected Overrides Sub OnBeforeColUpdate(ByVal e As BeforeColUpdateEventArgs)
+        Dim Colonna As MyDataGridNumericColumn = TryCast(e.Column.DataColumn, MyDataGridNumericColumn)
+        If Colonna IsNot Nothing AndAlso Not Colonna.EntroLimiti(e.Column.DataColumn.Text) Then
+            e.Cancel = True
+        Else
+            MyBase.OnBeforeColUpdate(e)
+        End If
+    End Sub
 
     ''' <summary>
     ''' Gives each column its caption and shows it only in its own split, with its width, lock,
@@ -96,16 +116,28 @@ End Class
 Public Class MyDataGridNumericColumn
     Inherits MyDataGridTextColumn
 
+    Private Massimo As Double = Double.MaxValue
+    Private Minimo As Double
+    Friend Decimali As Integer
+
     Public Sub New()
         Allineamento = valAllineamento.Centro
     End Sub
 
     ''' <summary>
-    ''' Limits the typed text to the digits of the maximum, plus the decimals.
+    ''' Keeps the values from Minimo to Massimo with at most Decimali decimals (see MyDataGrid), and
+    ''' the typed text to the digits of the maximum, plus the decimals.
     ''' </summary>
     Public Sub Definisci_Limiti(ByVal Massimo As Double, ByVal Minimo As Double, ByVal Decimali As Integer)
+        Me.Massimo = Massimo
+        Me.Minimo = Minimo
+        Me.Decimali = Decimali
         MaxLength = Math.Truncate(Massimo).ToString.Length + If(Decimali > 0, Decimali + 1, 0)
     End Sub
+
+    Friend Function EntroLimiti(ByVal Testo As String) As Boolean
+        Return MyNumericBox.EntroLimiti(Testo, Massimo, Minimo, Decimali)
+    End Function
 End Class
 
 ''' <summary>

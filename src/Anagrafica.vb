@@ -2500,13 +2500,13 @@ Public Class Anagrafica
         With New CostiRicavi
             .ConfigurazioniSoftware = ConfigurazioniSoftware
 
-            ' The dialog receives a freshly loaded list of hour configurations and the current
-            ' cost table. When it reports HasSaved, its table replaces dtCostiRicavi, whose rows
-            ' SALVA then saves.
+            ' The dialog receives a freshly loaded list of hour configurations and a copy of the
+            ' current cost table. When it reports HasSaved, its table replaces dtCostiRicavi, whose
+            ' rows SALVA then saves.
             .OrariConfiguratiInArchivio = GestioneOrariConfigurazione.Load("", False, False, False, False)
 
             'prende gli item Validi
-            .dtCostiRicavi = dtCostiRicavi
+            .dtCostiRicavi = dtCostiRicavi.Copy
 
             .ShowDialog()
             If .HasSaved Then

@@ -2,8 +2,8 @@ Imports C1.Win.C1TrueDBGrid
 
 ''' <summary>
 ''' Shows one employee's hourly cost and revenue rates in a grid and lets the user add, edit or
-''' logically delete entries in the caller's dtCostiRicavi table. On load the grid gets one split
-''' per configured work schedule, each holding that schedule's cost and revenue columns, plus a
+''' logically delete entries in dtCostiRicavi, a copy of the caller's table. On load the grid gets
+''' one split per configured work schedule, each holding that schedule's cost and revenue columns, plus a
 ''' leading split for start date and job order and a trailing split for the edit and delete buttons.
 ''' The edit and add buttons pass one row to the CostoRicavoGestione dialog as a list of
 ''' CostoRicavoClass items, then write the returned list back into that row. bModifica records
@@ -43,8 +43,9 @@ Public Class CostiRicavi
 	Private ReadOnly gridGestione_colElimina As New Configurazioni.MyDataGridCheckBoxColumn
 
 	''' <summary>
-	''' Shared with the caller and edited in place. It needs the columns ID, DataDa, CommessaID,
-	''' Commessa and Elimina, plus a Costo_ and a Ricavo_ column for each schedule code.
+	''' A copy of the caller's table, edited in place; the caller takes it back when HasSaved. It
+	''' needs the columns ID, DataDa, CommessaID, Commessa and Elimina, plus a Costo_ and a Ricavo_
+	''' column for each schedule code.
 	''' </summary>
 	Public Property dtCostiRicavi As New Data.DataTable
 

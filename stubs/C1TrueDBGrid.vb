@@ -46,6 +46,8 @@ Namespace C1.Win.C1TrueDBGrid
                 .AllowUserToResizeRows = False
                 .AllowUserToAddRows = False
                 .AllowUserToDeleteRows = False
+                .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+                .ColumnHeadersHeight = 18
             End With
             _band.Dock = DockStyle.Top
             _band.Height = 0
@@ -62,7 +64,8 @@ Namespace C1.Win.C1TrueDBGrid
             AddHandler Grid.CellClick, AddressOf Grid_CellClick
             AddHandler Grid.CellValidating, AddressOf Grid_CellValidating
             AddHandler Grid.CellValueChanged, AddressOf Grid_CellValueChanged
-            AddHandler Grid.DataError, Sub(s, e) e.ThrowException = False
+            AddHandler Grid.DataError, AddressOf Grid_DataError
+            AddHandler Grid.EditingControlShowing, AddressOf Grid_EditingControlShowing
         End Sub
 
 #Region " Settings "
@@ -150,6 +153,28 @@ Namespace C1.Win.C1TrueDBGrid
                 Return If(cm Is Nothing, Grid.Rows.Count, cm.Count) - If(HasPending(), 1, 0)
             End Get
         End Property
+
+        ''' <summary>Index of the current row.</summary>
+        Public ReadOnly Property Row As Integer
+            Get
+                Dim cm As CurrencyManager = Manager()
+                Return If(cm Is Nothing, Grid.CurrentCellAddress.Y, cm.Position)
+            End Get
+        End Property
+
+        ''' <summary>Index in Columns of the current cell's column; -1 when there is none.</summary>
+        Public ReadOnly Property Col As Integer
+            Get
+                Dim d As C1DisplayColumn = If(Grid.CurrentCell Is Nothing, Nothing, DisplayOf(Grid.CurrentCell.OwningColumn))
+                Return If(d Is Nothing, -1, Columns.IndexOf(d.DataColumn))
+            End Get
+        End Property
+
+        ''' <summary>Deletes the current row from the bound data.</summary>
+        Public Sub Delete()
+            Dim cm As CurrencyManager = Manager()
+            If cm IsNot Nothing AndAlso cm.Position >= 0 Then cm.RemoveAt(cm.Position)
+        End Sub
 
         Public Sub InsertHorizontalSplit(index As Integer)
             Splits.Insert(index, New Split(Me))
@@ -259,9 +284,12 @@ Namespace C1.Win.C1TrueDBGrid
             Return TryCast(Grid.BindingContext(_source, _member), CurrencyManager)
         End Function
 
-        ''' <summary>Commits the cell being edited and the current row into the data source.</summary>
+        ''' <summary>
+        ''' Commits the cell being edited and the current row into the data source; a refused value
+        ''' gives way to the old one.
+        ''' </summary>
         Public Sub UpdateData()
-            Grid.EndEdit()
+            If Not Grid.EndEdit() Then Grid.CancelEdit()
             Dim cm As CurrencyManager = Manager()
             If cm IsNot Nothing AndAlso cm.Position >= 0 AndAlso Not (HasPending() AndAlso cm.Current Is _pending AndAlso IsBlank(_pending.Row)) Then cm.EndCurrentEdit()
             Grid.Invalidate()
@@ -353,6 +381,14 @@ Namespace C1.Win.C1TrueDBGrid
             Return Nothing
         End Function
 
+        ''' <summary>The text being edited in the column's current cell, else the text it shows.</summary>
+        Friend Function GetColumnText(c As C1DataColumn) As String
+            Dim cell As DataGridViewCell = CurrentCellOf(c)
+            If cell Is Nothing Then Return ""
+            If cell.IsInEditMode AndAlso Grid.EditingControl IsNot Nothing Then Return Grid.EditingControl.Text
+            Return Convert.ToString(cell.FormattedValue)
+        End Function
+
         Friend Function GetColumnValue(c As C1DataColumn) As Object
             Dim drv As DataRowView = CurrentItem()
             If HasField(drv, c) Then Return drv(c.DataField)
@@ -390,12 +426,37 @@ Namespace C1.Win.C1TrueDBGrid
             Dim d As C1DisplayColumn = DisplayOf(cell.OwningColumn)
             If d Is Nothing Then Return
             Dim args As New BeforeColUpdateEventArgs(d)
-            RaiseEvent BeforeColUpdate(Me, args)
+            OnBeforeColUpdate(args)
             If args.Cancel Then
                 ' Keep the cell, then put its old value back once validation is over.
                 e.Cancel = True
-                If Grid.IsHandleCreated Then Grid.BeginInvoke(New Action(Sub() Grid.CancelEdit()))
+                If Grid.IsHandleCreated Then Grid.BeginInvoke(New Action(Sub()
+                                                                            Grid.CancelEdit()
+                                                                            Grid.Focus()
+                                                                        End Sub))
             End If
+        End Sub
+
+        Protected Overridable Sub OnBeforeColUpdate(e As BeforeColUpdateEventArgs)
+            RaiseEvent BeforeColUpdate(Me, e)
+        End Sub
+
+        ''' <summary>A value the cell can't take is refused: the cell gets its old value back.</summary>
+        Private Sub Grid_DataError(sender As Object, e As DataGridViewDataErrorEventArgs)
+            e.ThrowException = False
+            If Grid.IsCurrentCellInEditMode Then Grid.CancelEdit()
+            e.Cancel = False
+            Grid.Focus()
+        End Sub
+
+        ''' <summary>Keys typed into a cell reach the grid's KeyPress, as in the C1 grid.</summary>
+        Private Sub Grid_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+            RemoveHandler e.Control.KeyPress, AddressOf Editor_KeyPress
+            AddHandler e.Control.KeyPress, AddressOf Editor_KeyPress
+        End Sub
+
+        Private Sub Editor_KeyPress(sender As Object, e As KeyPressEventArgs)
+            OnKeyPress(e)
         End Sub
 
         Private Sub Grid_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)

@@ -88,6 +88,13 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property DataWidth As Integer
         Public ReadOnly Property ValueItems As New ValueItemSettings
 
+        ''' <summary>The text of this column in the current row, as being edited.</summary>
+        Public ReadOnly Property Text As String
+            Get
+                Return If(Owner Is Nothing, "", Owner.GetColumnText(Me))
+            End Get
+        End Property
+
         Public Property Value As Object
             Get
                 If Owner Is Nothing Then Return DBNull.Value

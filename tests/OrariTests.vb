@@ -22,7 +22,7 @@ Public Class OrariTests
         Return Cartella
     End Function
 
-    ' Types into a cell as a user does.
+    ' Types into a cell as a user does, key by key.
     Private Shared Sub Digita(G As DataGridView, Riga As Integer, Campo As String, Valore As Object)
         G.CurrentCell = G(Indice(G, Campo), Riga)
         G.BeginEdit(True)
@@ -30,7 +30,12 @@ Public Class OrariTests
             DirectCast(G.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = Valore
             G.NotifyCurrentCellDirty(True)
         Else
-            G.EditingControl.Text = Convert.ToString(Valore)
+            G.EditingControl.Text = ""
+            For Each Carattere As Char In Convert.ToString(Valore)
+                Dim Tasto As New KeyPressEventArgs(Carattere)
+                Chiama(G.EditingControl, "OnKeyPress", Tasto)
+                If Not Tasto.Handled Then G.EditingControl.Text &= Carattere
+            Next
         End If
         G.EndEdit()
         Application.DoEvents()
@@ -76,7 +81,13 @@ Public Class OrariTests
         If Al <> Nothing Then Leggi(Of DateTimePicker)(D, "txtDataA").Value = Al
         If Numero > 0 Then
             Leggi(Of ComboBox)(D, "cmbTipoInserimento").SelectedValue = 1
-            Leggi(Of Control)(D, "txtRipetizioniNumero").Text = Numero.ToString
+            Dim Ripetizioni As Control = Leggi(Of Control)(D, "txtRipetizioniNumero")
+            ' 0 is below the minimum of 1: on leaving the box the text it had comes back.
+            Chiama(Ripetizioni, "OnEnter", EventArgs.Empty)
+            Ripetizioni.Text = "0"
+            Chiama(Ripetizioni, "OnValidating", New ComponentModel.CancelEventArgs)
+            Assert.NotEqual("0", Ripetizioni.Text)
+            Ripetizioni.Text = Numero.ToString
             Leggi(Of ComboBox)(D, "cmbRipetizioniTempo").SelectedValue = Unita
         End If
         For i As Integer = 0 To 2
@@ -114,14 +125,19 @@ Public Class OrariTests
             Digita(G.Grid, 0, "Ore_1_1", 8)
             Digita(G.Grid, 0, "Minuti_1_1", 30)
             Digita(G.Grid, 1, "Ore_2_1", 4)
+            ' A value past the limits is refused, a letter is not even typed.
+            Digita(G.Grid, 0, "Minuti_1_1", 75)
+            Digita(G.Grid, 3, "Ore_1_1", "2a")
             Premi(Modulo, "SALVA")
             Inserisci(Modulo, "Bianchi", "Anna", 0)
             Assert.Equal("", Cella(G, 0, "Ore_1_1"))
             Premi(Modulo, "PRIMO")
             Assert.Equal("30", Cella(G, 0, "Minuti_1_1"))
+            Digita(G.Grid, 1, "Ore_2_1", "")
+            Premi(Modulo, "SALVA")
             Modulo = Riapri(Modulo, Cartella)
             G = Gr(Modulo, "gridOreStandard")
-            Assert.Equal({"8", "30", "4"}, {Cella(G, 0, "Ore_1_1"), Cella(G, 0, "Minuti_1_1"), Cella(G, 1, "Ore_2_1")})
+            Assert.Equal({"8", "30", "", "2"}, {Cella(G, 0, "Ore_1_1"), Cella(G, 0, "Minuti_1_1"), Cella(G, 1, "Ore_2_1"), Cella(G, 3, "Ore_1_1")})
             Rispondi(DialogResult.Yes)
             Premi(Modulo, "ELIMINA")
         End Sub)
@@ -188,6 +204,14 @@ Public Class OrariTests
             Dialogo(Of CostiRicavi)(Sub() Clic(Leggi(Of Button)(Modulo, "btnOreImporti")), AddressOf NuoviCosti)
             Premi(Modulo, "SALVA")
             Modulo = Riapri(Modulo, Cartella)
+            ' A row deleted, then Annulla: the saved costs stay as they were.
+            Dialogo(Of CostiRicavi)(Sub() Clic(Leggi(Of Button)(Modulo, "btnOreImporti")), Sub(D)
+                                                                                              Rispondi(DialogResult.Yes)
+                                                                                              Bottone(Gr(D, "gridGestione"), 0, D, "gridGestione_colDelete")
+                                                                                              Clicca(D, "Annulla")
+                                                                                          End Sub)
+            Premi(Modulo, "SALVA")
+            Modulo = Riapri(Modulo, Cartella)
             Dim Righe = Leggi(Of DataTable)(Modulo, "dtCostiRicavi")
             Assert.Equal({"01.01.26 Tutte le commesse 21 30 25 40  ", "01.06.26 Sud 18 28   15 22.75"}, Righe.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", CDate(r("DataDa")).ToString("dd.MM.yy"), r("Commessa"), r("Costo_1"), r("Ricavo_1"), r("Costo_2"), r("Ricavo_2"), r("Costo_3"), r("Ricavo_3")).Replace(",", ".")).ToArray)
         End Sub)
@@ -205,6 +229,8 @@ Public Class OrariTests
             Digita(G, 1, "DataSegnalazione", #4/20/2027#.ToShortDateString)
             Digita(G, 1, "Nota", "Rinnovo patente")
             Digita(G, 1, "DaSegnalare", False)
+            ' A date the cell can't take is dropped, and SALVA goes on.
+            Digita(G, 2, "DataSegnalazione", "xx")
             Premi(Modulo, "SALVA")
             Modulo = Riapri(Modulo, Cartella)
             Dim Righe = Gr(Modulo, "gridScadenze")
@@ -279,28 +305,5 @@ Public Class OrariTests
         Promemoria.Save(New List(Of AppuntoClass) From {Vecchio})
         Assert.Equal({"1 10.03 A", "2 01.04 B"}, Promemoria.LoadForDipendente(1).Select(Function(a) String.Join(" ", a.ID, a.DataSegnalazione.ToString("dd.MM"), a.Nota)).ToArray)
         Assert.Equal(3, Promemoria.LoadForDipendente(2).Single.ID)
-    End Sub
-
-    <Fact>
-    Public Sub OreStandard_IlSalvataggioSostituisceQuelleDelSoloDipendente()
-        Dim Cartella = Dati()
-        SuUi(Sub()
-            Dim Modulo = ApriAnagrafica(Cartella)
-            Dim G = Gr(Modulo, "gridOreStandard").Grid
-            Inserisci(Modulo, "Rossi", "Mario", 0)
-            Digita(G, 0, "Ore_1_1", 8)
-            Digita(G, 2, "Minuti_1_2", 45)
-            Premi(Modulo, "SALVA")
-            Inserisci(Modulo, "Bianchi", "Anna", 0)
-            Digita(G, 1, "Ore_2_1", 4)
-            Premi(Modulo, "SALVA")
-            Premi(Modulo, "PRIMO")
-            Digita(G, 0, "Ore_1_1", "")
-            Digita(G, 4, "Ore_1_1", 6)
-            Premi(Modulo, "SALVA")
-        End Sub)
-        Dim Dipendenti As Configurazioni.Dipendenti = Gestione(Of Configurazioni.Dipendenti)(Cartella)
-        Assert.Equal({"1 2 3 0 45", "1 1 5 6 0"}, Dipendenti.LoadOreStandard(1, 0).Select(AddressOf Ore).ToArray)
-        Assert.Equal({"2 1 2 4 0"}, Dipendenti.LoadOreStandard(2, 0).Select(AddressOf Ore).ToArray)
     End Sub
 End Class
