@@ -20,10 +20,10 @@ End Enum
 ''' Fills the Word template once per employee of IDs, in that order, and writes one file per
 ''' employee, named Cognome_Nome_Codice, into SavingPath (created when missing). The dialog runs
 ''' the export as soon as it shows, with a progress bar and the list of the files made.
-''' A placeholder is the name of an archive column between guillemets, «Cognome»; the pseudo-field
-''' «TipoAssunzioneDescrizione» gives the hiring type's text. Placeholders are replaced in the text
-''' of word/document.xml and of the headers and footers; a placeholder Word has split over several
-''' runs still works, its value going into the first run. Unknown names stay as they are.
+''' A placeholder is the name of an archive column between guillemets, «Cognome». Placeholders are
+''' replaced in the text of word/document.xml and of the headers and footers; a placeholder Word
+''' has split over several runs still works, its value going into the first run. Unknown names stay
+''' as they are.
 ''' LibreOffice (soffice, headless, with a private profile) converts to PDF in Word's place.
 ''' </summary>
 Public Class ExportData
@@ -153,14 +153,10 @@ Public Class ExportData
     End Sub
 
     ''' <summary>
-    ''' Text of a field of the employee: dates as short dates, TipoAssunzioneDescrizione as the
-    ''' hiring type's text, Nothing for a name that is neither a column nor that pseudo-field.
+    ''' Text of a field of the employee: dates as short dates, Nothing for a name that is not a
+    ''' column.
     ''' </summary>
     Private Function Valore(ByVal Riga As DataRow, ByVal Campo As String) As String
-        If Campo = "TipoAssunzioneDescrizione" Then
-            If Not Riga.Table.Columns.Contains("TipoAssunzione") OrElse Riga.IsNull("TipoAssunzione") Then Return String.Empty
-            Return ConfigurazioniSoftware.GetDipendenteTipoAssunzioneDescription(CInt(Riga("TipoAssunzione")))
-        End If
         If Not Riga.Table.Columns.Contains(Campo) Then Return Nothing
         If Riga.IsNull(Campo) Then Return String.Empty
         If TypeOf Riga(Campo) Is Date Then Return CDate(Riga(Campo)).ToShortDateString
@@ -197,15 +193,15 @@ Public Class ExportData
     End Sub
 
     ''' <summary>
-    ''' LibreOffice's soffice: on the PATH, else where the Debian package or Windows puts it;
-    ''' empty when not found.
+    ''' LibreOffice's soffice: on the PATH, else where the Debian package puts it; empty when not
+    ''' found.
     ''' </summary>
     Private Shared Function TrovaSoffice() As String
         Dim Percorsi As New List(Of String)
         For Each Cartella As String In If(Environment.GetEnvironmentVariable("PATH"), String.Empty).Split(IO.Path.PathSeparator)
-            If Cartella <> String.Empty Then Percorsi.AddRange({IO.Path.Combine(Cartella, "soffice"), IO.Path.Combine(Cartella, "soffice.exe")})
+            If Cartella <> String.Empty Then Percorsi.Add(IO.Path.Combine(Cartella, "soffice"))
         Next
-        Percorsi.AddRange({"/usr/bin/soffice", "/usr/lib/libreoffice/program/soffice", "C:\Program Files\LibreOffice\program\soffice.exe"})
+        Percorsi.AddRange({"/usr/bin/soffice", "/usr/lib/libreoffice/program/soffice"})
         Return If(Percorsi.FirstOrDefault(Function(p) IO.File.Exists(p)), String.Empty)
     End Function
 

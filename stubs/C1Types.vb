@@ -145,13 +145,10 @@ Namespace C1.Win.C1TrueDBGrid
 
     ''' <summary>One display column per column of the grid, made when first asked for.</summary>
     Public Class C1DisplayColumnCollection
-        Implements IEnumerable(Of C1DisplayColumn)
-        Private ReadOnly _owner As C1TrueDBGrid
         Private ReadOnly _split As Split
         Private ReadOnly _map As New Dictionary(Of C1DataColumn, C1DisplayColumn)
 
-        Friend Sub New(owner As C1TrueDBGrid, split As Split)
-            _owner = owner
+        Friend Sub New(split As Split)
             _split = split
         End Sub
 
@@ -165,28 +162,6 @@ Namespace C1.Win.C1TrueDBGrid
                 Return d
             End Get
         End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As C1DisplayColumn
-            Get
-                Return Item(_owner.Columns(index))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _owner.Columns.Count
-            End Get
-        End Property
-
-        Public Iterator Function GetEnumerator() As IEnumerator(Of C1DisplayColumn) Implements IEnumerable(Of C1DisplayColumn).GetEnumerator
-            For Each c As C1DataColumn In _owner.Columns
-                Yield Item(c)
-            Next
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>A group of columns with a caption drawn above them.</summary>
@@ -197,7 +172,7 @@ Namespace C1.Win.C1TrueDBGrid
 
         Friend Sub New(owner As C1TrueDBGrid)
             _owner = owner
-            DisplayColumns = New C1DisplayColumnCollection(owner, Me)
+            DisplayColumns = New C1DisplayColumnCollection(Me)
         End Sub
 
         ''' <summary>May hold Environment.NewLine for two lines.</summary>

@@ -320,13 +320,3 @@ Public Module DialoghiFile
         Orologio.Start()
     End Sub
 End Module
-
-''' <summary>
-''' Dialogs that open further dialogs: the dialog of type T that Apri opens gets the action.
-''' </summary>
-Public Module DialoghiAnnidati
-    Public Sub Dialogo(Of T As Form)(ByVal Apri As Action, ByVal Azione As Action(Of T))
-        Quando(Of T)(Azione)
-        Apri()
-    End Sub
-End Module

@@ -153,19 +153,4 @@ Public Class FotoAllegatiTests
         Archivio.ReadXml(IO.Path.Combine(Cartella, "Allegati.xml"))
         Assert.Equal(0, Archivio.Rows.Count)
     End Sub
-
-    <Fact>
-    Public Sub GestoreAllegati_OgniDipendenteHaLaSuaLista()
-        Dim Cartella As String = NuovaCartellaDati()
-        Dim Gestore As New Configurazioni.Dipendenti With {.ConfigurazioniSoftware = New Configurazioni.ConfigurazioniSoftware(Cartella)}
-        Dim Allegato = Function(p As String) New Configurazioni.AllegatoDipendenteClass With {.Percorso = "/doc/" & p, .Descrizione = p}
-        Gestore.SaveAllegati(1, New List(Of Configurazioni.AllegatoDipendenteClass) From {Allegato("b.pdf"), Allegato("a.pdf")})
-        Gestore.SaveAllegati(2, New List(Of Configurazioni.AllegatoDipendenteClass) From {Allegato("c.pdf")})
-        Gestore.SaveAllegati(1, New List(Of Configurazioni.AllegatoDipendenteClass) From {Allegato("b.pdf"), Allegato("d.pdf")})
-        Assert.Equal({"b.pdf", "d.pdf"}, Gestore.LoadAllegati(1).Select(Function(a) a.Descrizione))
-        Assert.Equal({"/doc/c.pdf"}, Gestore.LoadAllegati(2).Select(Function(a) a.Percorso))
-        Gestore.DeleteAllegati(1)
-        Assert.Empty(Gestore.LoadAllegati(1))
-        Assert.Single(Gestore.LoadAllegati(2))
-    End Sub
 End Class

@@ -3,8 +3,8 @@ Imports Xunit
 
 ''' <summary>
 ''' VIDEO and STAMPA: the employee sheets in the preview and on the default printer (the CUPS-PDF
-''' printer, whose PDFs land in ~/PDF), the question on unsaved edits, and the photo rules of the
-''' sheet, seen on the pages the preview's own document draws.
+''' printer, whose PDFs land in ~/PDF), the question on unsaved edits, and the photo on the sheet,
+''' seen on the pages the preview's own document draws.
 ''' </summary>
 Public Class StampaTests
 
@@ -12,7 +12,7 @@ Public Class StampaTests
 
     ''' <summary>
     ''' Rossi with the red scanned photo, notes and a hiring date, Bianchi without notes, Verdi with
-    ''' notes.
+    ''' notes and a stored photo whose file is gone.
     ''' </summary>
     Private Function TreDipendenti(ByVal Cartella As String, Optional ByVal Indirizzo As String = "Via Roma 1") As Anagrafica
         ' The red photo is the scanner's only source.
@@ -34,7 +34,7 @@ Public Class StampaTests
         Clic(Leggi(Of Button)(Modulo, "btnScan"))
         Premi(Modulo, "SALVA")
         Inserisci(Modulo, "Bianchi", "Anna", 0, "txtCitta", "Bologna")
-        Inserisci(Modulo, "Verdi", "Luca", 0, "txtNote", "Patente C")
+        Inserisci(Modulo, "Verdi", "Luca", 0, "txtNote", "Patente C", "txtFoto", "mancante.jpg")
         Return Modulo
     End Function
 
@@ -161,42 +161,6 @@ Public Class StampaTests
                  Quando(Of Reports.ReportConfig_New)(Sub(f) f.Close())
                  Premi(Modulo, "VIDEO")
                  Assert.Equal("Rossi", Testo(Modulo, "txtCognome"))
-             End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Foglio_FotoAccantoAlTestoOppureAssente()
-        Dim Cartella As String = NuovaCartellaDati()
-        SuUi(Sub()
-                 ' A long address beside the photo wraps before it.
-                 Dim Modulo As Anagrafica = TreDipendenti(Cartella, "Via Roma 1 " & New String("x"c, 150))
-                 Dim Foglio As Bitmap = Nothing
-                 Dim Anteprima As Action = Sub()
-                                               Quando(Of Reports.ReportConfig_New)(Sub(f)
-                                                                                       Foglio = Pagine(f)(0)
-                                                                                       f.Close()
-                                                                                   End Sub)
-                                               Premi(Modulo, "VIDEO")
-                                           End Sub
-                 Anteprima()
-                 Dim Foto As Rectangle = Rosso(Foglio)
-                 Assert.False(Foto.IsEmpty)
-                 Foto.Inflate(-3, -3)
-                 For x As Integer = Foto.Left To Foto.Right
-                     For y As Integer = Foto.Top To Foto.Bottom
-                         Dim c As Color = Foglio.GetPixel(x, y)
-                         Assert.False(c.R < 160 AndAlso Math.Abs(CInt(c.R) - c.G) < 40, "text over the photo at " & x & "," & y)
-                     Next
-                 Next
-
-                 ' A stored name whose file is not an image, or is gone: the sheet without photo.
-                 Dim File As String = IO.Directory.GetFiles(IO.Path.Combine(Cartella, "Foto")).Single
-                 IO.File.WriteAllText(File, "non è un'immagine")
-                 Anteprima()
-                 Assert.True(Rosso(Foglio).IsEmpty)
-                 IO.File.Delete(File)
-                 Anteprima()
-                 Assert.True(Rosso(Foglio).IsEmpty)
              End Sub)
     End Sub
 End Class

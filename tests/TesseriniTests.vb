@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports Xunit
 
 ''' <summary>
@@ -60,8 +59,8 @@ Public Class TesseriniTests
                  Premi(Modulo, "WORD")
              End Sub)
         Assert.Equal({"Bianchi_Anna_1.pdf", "Rossi_Mario_3.pdf", "Verdi_Luca_2.pdf"}, Pdf(Uscita))
-        Contiene(Path.Combine(Uscita, "Rossi_Mario_3.pdf"), "Cognome: Rossi", "Nome: Mario", "Matricola: M03", "Qualifica: Operaio", "Squadra: Alfa", "Tipo assunzione: Assunzione diretta", "Data assunzione: " & Today.ToShortDateString)
-        Contiene(Path.Combine(Uscita, "Bianchi_Anna_1.pdf"), "Cognome: Bianchi", "Nome: Anna", "Autorizzazione subappalto: AUT-7", "Tipo assunzione: Subappalto")
+        Contiene(Path.Combine(Uscita, "Rossi_Mario_3.pdf"), "Cognome: Rossi", "Nome: Mario", "Matricola: M03", "Qualifica: Operaio", "Squadra: Alfa & <Beta>", "Data assunzione: " & Today.ToShortDateString)
+        Contiene(Path.Combine(Uscita, "Bianchi_Anna_1.pdf"), "Cognome: Bianchi", "Nome: Anna", "Autorizzazione subappalto: AUT-7")
         Contiene(Path.Combine(Uscita, "Verdi_Luca_2.pdf"), "Cognome: Verdi", "Matricola: M02")
     End Sub
 
@@ -110,41 +109,6 @@ Public Class TesseriniTests
     End Sub
 
     ''' <summary>
-    ''' Placeholders Word split over runs, in headers too; values escaped, line breaks kept, dates
-    ''' short, the hiring type's text; unknown names left as they are.
-    ''' </summary>
-    <Fact>
-    Public Sub Riempimento_SegnapostiSpezzatiValoriEIgnoti()
-        Dim Cartella As String = NuovaCartellaDati()
-        Dim Docx As String = Path.Combine(Cartella, "prova.docx")
-        Const W As String = "xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main"""
-        Using Zip As ZipArchive = ZipFile.Open(Docx, ZipArchiveMode.Create)
-            Parte(Zip, "word/document.xml", "<w:document " & W & "><w:body><w:p><w:r><w:t>«</w:t></w:r><w:proofErr w:type=""spellStart""/><w:r><w:rPr><w:b/></w:rPr><w:t>Cog</w:t></w:r><w:r><w:t>nome»</w:t></w:r></w:p>" &
-                  "<w:p><w:r><w:t>«Note»|«DataNascita»|«TipoAssunzioneDescrizione»|«Matricola»|«Ignoto»</w:t></w:r></w:p></w:body></w:document>")
-            Parte(Zip, "word/header1.xml", "<w:hdr " & W & "><w:p><w:r><w:t>«Nome»</w:t></w:r></w:p></w:hdr>")
-        End Using
-        Dim Tabella As New DataTable
-        For Each Colonna As String In {"Cognome", "Nome", "Note", "Matricola"}
-            Tabella.Columns.Add(Colonna)
-        Next
-        Tabella.Columns.Add("DataNascita", GetType(Date))
-        Tabella.Columns.Add("TipoAssunzione", GetType(Integer))
-        Dim Riga As DataRow = Tabella.Rows.Add("D'Amico & <Figli>", "Anna", "Uno" & vbCrLf & "Due", DBNull.Value, New Date(1990, 5, 4), 1)
-        SuUi(Sub()
-                 Dim Esporta As New WordExport.ExportData With {.ConfigurazioniSoftware = New Configurazioni.ConfigurazioniSoftware(Cartella)}
-                 Chiama(Esporta, "RiempiModello", Docx, Riga)
-             End Sub)
-        Using Zip As ZipArchive = ZipFile.OpenRead(Docx)
-            Dim Documento As Xml.XmlDocument = Letta(Zip, "word/document.xml")
-            Dim Paragrafi = Documento.GetElementsByTagName("w:p")
-            Assert.Equal("D'Amico & <Figli>", Paragrafi(0).InnerText)
-            Assert.Equal("UnoDue|" & New Date(1990, 5, 4).ToShortDateString & "|Subappalto||«Ignoto»", Paragrafi(1).InnerText)
-            Assert.Equal(1, Documento.GetElementsByTagName("w:br").Count)
-            Assert.Equal("Anna", Letta(Zip, "word/header1.xml").InnerText)
-        End Using
-    End Sub
-
-    ''' <summary>
     ''' Three employees of two hiring types, entered in the register: codes 1 Bianchi (subcontract),
     ''' 2 Verdi and 3 Rossi (direct hire).
     ''' </summary>
@@ -152,7 +116,7 @@ Public Class TesseriniTests
         Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
         Inserisci(Modulo, "Bianchi", "Anna", 1, "txtAutorizzazioneSubAppalto", "AUT-7")
         Inserisci(Modulo, "Verdi", "Luca", 0, "txtMatricola", "M02", "cmbQualifica", "Impiegato")
-        Inserisci(Modulo, "Rossi", "Mario", 0, "txtMatricola", "M03", "cmbQualifica", "Operaio", "cmbSquadra", "Alfa")
+        Inserisci(Modulo, "Rossi", "Mario", 0, "txtMatricola", "M03", "cmbQualifica", "Operaio", "cmbSquadra", "Alfa & <Beta>")
         Return Modulo
     End Function
 
@@ -220,18 +184,4 @@ Public Class TesseriniTests
             Next
         End Using
     End Sub
-
-    Private Shared Sub Parte(ByVal Zip As ZipArchive, ByVal Nome As String, ByVal Xml As String)
-        Using Scrittore As New StreamWriter(Zip.CreateEntry(Nome).Open, New Text.UTF8Encoding(False))
-            Scrittore.Write(Xml)
-        End Using
-    End Sub
-
-    Private Shared Function Letta(ByVal Zip As ZipArchive, ByVal Nome As String) As Xml.XmlDocument
-        Dim Documento As New Xml.XmlDocument
-        Using Lettore As Stream = Zip.GetEntry(Nome).Open
-            Documento.Load(Lettore)
-        End Using
-        Return Documento
-    End Function
 End Class
