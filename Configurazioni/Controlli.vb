@@ -164,7 +164,8 @@ Public Class MyNumericBox
     End Function
 
     ''' <summary>
-    ''' True when the text is empty, or a number from Minimo to Massimo with at most Decimali decimals.
+    ''' True when the text is empty, or a number from Minimo to Massimo with at most Decimali
+    ''' decimals.
     ''' </summary>
     Friend Shared Function EntroLimiti(ByVal Testo As String, ByVal Massimo As Double, ByVal Minimo As Double, ByVal Decimali As Integer) As Boolean
         If String.IsNullOrEmpty(Testo) Then Return True

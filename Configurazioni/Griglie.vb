@@ -36,7 +36,8 @@ Public Class MyDataGrid
     End Function
 
     ''' <summary>
-    ''' In a number column only digits, and the decimal separator when decimals are allowed, can be typed.
+    ''' In a number column only digits, and the decimal separator when decimals are allowed, can be
+    ''' typed.
     ''' </summary>
     Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
         Dim Colonna As MyDataGridNumericColumn = If(Col >= 0 AndAlso Col < Columns.Count, TryCast(Columns(Col), MyDataGridNumericColumn), Nothing)

@@ -2,8 +2,8 @@ Imports C1.Win.C1TrueDBGrid
 
 ''' <summary>
 ''' Shows one employee's hourly cost and revenue rates in a grid and lets the user add, edit or
-''' logically delete entries in dtCostiRicavi, a copy of the caller's table. On load the grid gets
-''' one split per configured work schedule, each holding that schedule's cost and revenue columns, plus a
+''' logically delete entries in a copy of the caller's dtCostiRicavi. On load the grid gets one split
+''' per configured work schedule, each holding that schedule's cost and revenue columns, plus a
 ''' leading split for start date and job order and a trailing split for the edit and delete buttons.
 ''' The edit and add buttons pass one row to the CostoRicavoGestione dialog as a list of
 ''' CostoRicavoClass items, then write the returned list back into that row. bModifica records
