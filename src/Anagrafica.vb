@@ -91,9 +91,9 @@ Public Class Anagrafica
     Private OrariWithResiudo_ConfiguratiInArchivio As New List(Of Configurazioni.OrarioConfigurazioneClass)
     Private ReadOnly btnOreResidui As New Configurazioni.MyButton(1)
     ''' <summary>
-    ''' Residual hours of the current employee. AggiornaGrid replaces it only when standard-hour
-    ''' columns exist, and so does the residual-hours dialog when it reports HasSaved. NUOVO clears
-    ''' it, and SALVA writes it through SaveOrariResidui.
+    ''' Residual hours of the current employee. AggiornaGrid replaces it with the stored ones, and
+    ''' so does the residual-hours dialog when it reports HasSaved. NUOVO clears it, and SALVA
+    ''' writes it through SaveOrariResidui.
     ''' </summary>
     Private OrariResiduiList As New List(Of Configurazioni.OrarioResiduoClass)
 
@@ -1416,8 +1416,8 @@ Public Class Anagrafica
     ''' <summary>
     ''' Reloads the per-employee grids for whatever code txtCodice holds. It always resets the
     ''' dismissal-date display, the day rows, the cost rows and the reminders. With a code it also
-    ''' loads stored costs and, when hour columns exist, standard hours, residual hours and
-    ''' reminders. Called at load, after each save, and after every reload of the form fields.
+    ''' loads stored costs, residual hours and reminders and, when hour columns exist, standard
+    ''' hours. Called at load, after each save, and after every reload of the form fields.
     ''' </summary>
     Private Sub AggiornaGrid()
         Dim rowGrid As DataRow
@@ -1566,37 +1566,36 @@ Public Class Anagrafica
                 Next row
                 gridOreStandard.SetDataBinding(dtGiorni, String.Empty, True)
                 gridOreStandard.Visible = True
-
-                '****************************
-                'Orari Residuo
-                '****************************
-                OrariResiduiList = GestioneDipendenti.LoadOrariResidui(DipendenteCodice)
-
-                '****************************
-                'Scadenze/Appunti
-                '****************************
-
-
-                For Each Appunto As Configurazioni.AppuntoClass In GestioneAppunti.LoadForDipendente(DipendenteCodice)
-                    ' Each stored reminder gets a row whose DataSegnalazioneOld keeps the loaded
-                    ' date, so a changed date can still be matched to the stored record on save.
-                    rowGrid = dtScadenze.Rows.Add
-
-                    rowGrid.Item("ID") = Appunto.ID
-                    rowGrid.Item("DataSegnalazioneOld") = Appunto.DataSegnalazione
-                    rowGrid.Item("DataSegnalazione") = Appunto.DataSegnalazione
-                    rowGrid.Item("Nota") = Appunto.Nota
-                    rowGrid.Item("DaSegnalare") = Appunto.DaSegnalare
-                    rowGrid.Item("Elimina") = False
-
-                Next Appunto
-
-                ' The view shows only current rows whose Elimina is False; rows typed into the
-                ' grid reach dtScadenze through it.
-                Dim dtView As DataView = New DataView(dtScadenze, "NOT Elimina", String.Empty, DataViewRowState.CurrentRows)
-                gridScadenze.SetDataBinding(dtView, String.Empty, True)
-
             End If
+
+            '****************************
+            'Orari Residuo
+            '****************************
+            OrariResiduiList = GestioneDipendenti.LoadOrariResidui(DipendenteCodice)
+
+            '****************************
+            'Scadenze/Appunti
+            '****************************
+
+
+            For Each Appunto As Configurazioni.AppuntoClass In GestioneAppunti.LoadForDipendente(DipendenteCodice)
+                ' Each stored reminder gets a row whose DataSegnalazioneOld keeps the loaded
+                ' date, so a changed date can still be matched to the stored record on save.
+                rowGrid = dtScadenze.Rows.Add
+
+                rowGrid.Item("ID") = Appunto.ID
+                rowGrid.Item("DataSegnalazioneOld") = Appunto.DataSegnalazione
+                rowGrid.Item("DataSegnalazione") = Appunto.DataSegnalazione
+                rowGrid.Item("Nota") = Appunto.Nota
+                rowGrid.Item("DaSegnalare") = Appunto.DaSegnalare
+                rowGrid.Item("Elimina") = False
+
+            Next Appunto
+
+            ' The view shows only current rows whose Elimina is False; rows typed into the
+            ' grid reach dtScadenze through it.
+            Dim dtView As DataView = New DataView(dtScadenze, "NOT Elimina", String.Empty, DataViewRowState.CurrentRows)
+            gridScadenze.SetDataBinding(dtView, String.Empty, True)
 
 
         End If
@@ -1706,12 +1705,14 @@ Public Class Anagrafica
             .ShowDialog()
 
             If .bSeleziona Then
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = CType(.ScannedImage, Image)
                 txtFoto.Text = FunzioniFiles.File.GetValidName(.FileName) & ".jpg"
                 .ScannedImage.Save(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text)
                 bModifica = True
             End If
             Me.Visible = True
+            .Dispose()
         End With
     End Sub
 
@@ -1736,7 +1737,7 @@ Public Class Anagrafica
                 ' The name length is used as a Boolean, so an empty selection does nothing.
                 If (.FileName.Length) Then
                     Try
-                        Image.FromFile(.FileName)
+                        Image.FromFile(.FileName).Dispose()
 
                         Dim FileName As String = System.IO.Path.GetFileName(.FileName)
                         ' The file is copied into the photo folder only when no file of that name
@@ -1746,7 +1747,9 @@ Public Class Anagrafica
                         If Not FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesFoto & FileName) Then System.IO.File.Copy(.FileName, ConfigurazioniSoftware.PercorsoFilesFoto & FileName)
 
                         txtFoto.Text = FileName
+                        Dim Precedente As Image = picFoto.Image
                         picFoto.Image = System.Drawing.Image.FromFile(ConfigurazioniSoftware.PercorsoFilesFoto & FileName)
+                        If Precedente IsNot Nothing Then Precedente.Dispose()
                         bModifica = True
                     Catch ex As Exception
                         MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(150), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -1776,6 +1779,7 @@ Public Class Anagrafica
     ''' Clears the displayed picture and the stored file name, so that SALVA saves no photo.
     ''' </summary>
     Private Sub btnNoFoto_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNoFoto.Click
+        If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
         picFoto.Image = Nothing
         txtFoto.Text = String.Empty
         bModifica = True
@@ -2009,6 +2013,7 @@ Public Class Anagrafica
                 OrariResiduiList.Clear()
                 AllegatiList.Clear()
                 txtCodice.Text = String.Empty
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 txtCognome.Focus()
                 bModifica = False
@@ -2236,6 +2241,11 @@ Public Class Anagrafica
 
                     AggiornaGrid()
 
+                ElseIf RigaDaSalvare IsNot RowDipendente Then
+                    ' A new row that SalvataggioDati could not fill is dropped with its code, so the
+                    ' form stays a new record and the next save adds it again.
+                    RigaDaSalvare.Delete()
+                    txtCodice.Text = String.Empty
                 End If
                 ' SaveTable and the dismissal-date reset also run when SalvataggioDati returned
                 ' False.
@@ -2255,6 +2265,7 @@ Public Class Anagrafica
                 ' for a new record.
                 If txtCodice.Text.Length > 0 Then
                     ConfigurazioniSoftware.AzzeraForm(Me)
+                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                     picFoto.Image = Nothing
                     ConfigurazioniSoftware.RiempiForm(Me, RowDipendente)
                     If (txtFoto.Text.Trim.Length > 0) AndAlso FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text) Then picFoto.Image = System.Drawing.Image.FromFile(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text)
@@ -2265,6 +2276,7 @@ Public Class Anagrafica
 
                 Else
                     ConfigurazioniSoftware.AzzeraForm(Me)
+                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                     picFoto.Image = Nothing
                     AllegatiList.Clear()
                     AggiornaGrid()
@@ -2292,6 +2304,7 @@ Public Class Anagrafica
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 OrariResiduiList.Clear()
                 AllegatiList.Clear()
@@ -2305,6 +2318,7 @@ Public Class Anagrafica
                 If GestioneDipendenti.dtArchivio.Rows.Count = 0 OrElse (bModifica AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(107) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(108), ConfigurazioniSoftware.DescrizioniInLingua.Item(109), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No) Then Exit Sub
                 Me.Cursor = Cursors.WaitCursor
                 ConfigurazioniSoftware.AzzeraForm(Me)
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 ' Selecting in the hidden combo yields the code, from which RowDipendente is
                 ' fetched and loaded. The photo is loaded only when a name is stored and the file
@@ -2330,6 +2344,7 @@ Public Class Anagrafica
                 ' lands on Indice − 1, so index 4 goes to 3.
                 Dim Indice As Integer = cmbDipendentiMuovi.SelectedIndex
                 ConfigurazioniSoftware.AzzeraForm(Me)
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 cmbDipendentiMuovi.SelectedIndex = 0
                 cmbDipendentiMuovi.SelectedIndex = Indice - 1
@@ -2353,6 +2368,7 @@ Public Class Anagrafica
                 ' Same pattern as PRECEDENTE in the other direction: index 4 goes to 5.
                 Dim Indice As Integer = cmbDipendentiMuovi.SelectedIndex
                 ConfigurazioniSoftware.AzzeraForm(Me)
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 cmbDipendentiMuovi.SelectedIndex = 0
                 cmbDipendentiMuovi.SelectedIndex = Indice + 1
@@ -2372,6 +2388,7 @@ Public Class Anagrafica
                 If GestioneDipendenti.dtArchivio.Rows.Count = 0 OrElse (bModifica AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(107) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(108), ConfigurazioniSoftware.DescrizioniInLingua.Item(109), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No) Then Exit Sub
                 Me.Cursor = Cursors.WaitCursor
                 ConfigurazioniSoftware.AzzeraForm(Me)
+                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                 picFoto.Image = Nothing
                 ' Jumps to the combo's last item; the rest mirrors PRIMO.
                 cmbDipendentiMuovi.SelectedIndex = cmbDipendentiMuovi.Items.Count - 1
@@ -2431,6 +2448,7 @@ Public Class Anagrafica
                     RowDipendente = .RowDipendente
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
+                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
                     picFoto.Image = Nothing
                     ' The returned row may be Nothing; then the form stays cleared and no grids or
                     ' attachments are loaded.

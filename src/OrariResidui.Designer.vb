@@ -9,6 +9,8 @@ Partial Class OrariResidui
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The background image is loaded from its file at each opening.
+            If disposing AndAlso Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -478,13 +478,16 @@ Public Class OrariResidui
             dr.Item("DataDa") = Me.OrariResidui_Grid(OrarioID).Item(0).DataDa
             dr.Item("DataA") = Me.OrariResidui_Grid(OrarioID).Item(0).DataA
             For Each Riga As OrarioResiduoClass In Me.OrariResidui_Grid(OrarioID)
-                ' Linear lookup of the balance's schedule position among the configured codes.
+                ' Linear lookup of the balance's schedule position among the configured codes; a
+                ' balance of a schedule no longer configured has no columns and is not shown.
+                c = -1
                 For Each Codice As Double In Me.OrariConfiguratiList.Keys
                     If Riga.OrarioCodice = Codice Then
                         c = Me.OrariConfiguratiList(Codice)
                         Exit For
                     End If
                 Next
+                If c < 0 Then Continue For
                 ' Schedules without a balance in this period leave their columns as DBNull.
                 dr.Item("OrarioCodice_" & c.ToString.Trim) = Riga.OrarioCodice
                 dr.Item("Giorni_" & c.ToString.Trim) = Riga.Giorni

@@ -521,18 +521,15 @@ Public Class OrarioResiduoGestione
             Me.dtOrari.AcceptChanges()
 
             Dim rowOrari As DataRow = Me.dtOrari.Rows(0)
-            ' The incoming balances are cleared here; the results are built into RowResiduiList
-            ' instead.
-            Me.RowResidui.Clear()
 
             ' Maps each period's start date to its end date; starts only increase in repeated
             ' mode, so no key repeats.
             Dim datePeriods As New Dictionary(Of Date, Date)
             Dim addDate As Date
             If DirectCast(Me.cmbTipoInserimento.SelectedValue, Integer) = 0 Then
-                ' Single-period mode produces exactly one period, from the start date to the end
-                ' date as entered.
-                datePeriods.Add(Me.txtDataDa.Value.Date, Me.txtDataA.Value.Date)
+                ' Single-period mode produces one period, from the start date to the end date as
+                ' entered, unless the end date comes before the start date.
+                If Me.txtDataA.Value.Date >= Me.txtDataDa.Value.Date Then datePeriods.Add(Me.txtDataDa.Value.Date, Me.txtDataA.Value.Date)
             Else
                 Dim dateDa As Date = Me.txtDataDa.Value.Date
                 Dim dateA As Date = Me.txtDataA.Value.Date
@@ -581,6 +578,11 @@ Public Class OrarioResiduoGestione
 
                 End While
             End If
+
+            ' With no period, OK does nothing and the incoming balances stay. Otherwise they are
+            ' cleared here; the results are built into RowResiduiList instead.
+            If datePeriods.Count = 0 Then Exit Sub
+            Me.RowResidui.Clear()
 
             ' Numbers the periods from 1 to form the RowResiduiList keys.
             Dim increment As Integer = 0

@@ -22,6 +22,23 @@ Public Class AnagraficaTests
         Assert.Equal(2, Archivio.Rows.Count)
         Assert.Equal("AUT-7", Archivio.Rows(1)("AutorizzazioneSubAppalto"))
         Assert.Equal("M01", Archivio.Rows(0)("Matricola"))
+
+        ' An archive that keeps Cap as a number can't take a foreign one: that save adds nothing
+        ' and gives no code, and the next one adds the employee without touching the others.
+        Archivio.Columns.Remove("Cap")
+        Archivio.Columns.Add("Cap", GetType(Integer))
+        Archivio.WriteXml(IO.Path.Combine(Cartella, "Dipendenti.xml"), XmlWriteMode.WriteSchema)
+        SuUi(Sub()
+                 Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
+                 Dim Modulo As Anagrafica = ApriAnagrafica(Cartella)
+                 Assert.Equal(String.Empty, Inserisci(Modulo, "Verdi", "Luca", 0, "txtCap", "SW1A 1AA"))
+                 Scrivi(Modulo, "txtCap", "40100")
+                 Premi(Modulo, "SALVA")
+                 Assert.Equal("3", Testo(Modulo, "txtCodice"))
+             End Sub)
+        Archivio = New DataTable
+        Archivio.ReadXml(IO.Path.Combine(Cartella, "Dipendenti.xml"))
+        Assert.Equal({"Rossi", "Bianchi", "Verdi"}, Archivio.Rows.Cast(Of DataRow).Select(Function(r) r("Cognome")).ToArray)
     End Sub
 
     <Fact>

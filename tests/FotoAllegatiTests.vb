@@ -51,6 +51,10 @@ Public Class FotoAllegatiTests
                  Modulo = Riapri(Modulo, Cartella)
                  Premi(Modulo, "ABBANDONA")
                  Assert.Equal(New Size(30, 40), Foto(Modulo).Size)
+                 ' Moving on releases the photo shown before, and with it its file.
+                 Dim Mostrata As Image = Foto(Modulo)
+                 Premi(Modulo, "PRIMO")
+                 Assert.Throws(Of ArgumentException)(Function() Mostrata.Width)
                  Clic(Leggi(Of Button)(Modulo, "btnNoFoto"))
                  Assert.Null(Foto(Modulo))
                  Assert.True(Leggi(Of Boolean)(Modulo, "bModifica"))

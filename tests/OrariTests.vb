@@ -252,6 +252,18 @@ Public Class OrariTests
             Modulo = Riapri(Modulo, Cartella)
             Assert.Equal({"1", "Rinnovo patente"}, {Gr(Modulo, "gridScadenze").RowCount.ToString, Cella(Gr(Modulo, "gridScadenze"), 0, "Nota")})
         End Sub)
+        ' With no hour configuration that gives the hours grid columns, the employee shown still
+        ' brings his reminders and residual hours, and SALVA keeps them.
+        Dim Configurazione As String = IO.Path.Combine(Cartella, "OrariConfigurazione.xml")
+        IO.File.WriteAllText(Configurazione, IO.File.ReadAllText(Configurazione).Replace("<HasDefault>true", "<HasDefault>false"))
+        Gestione(Of Configurazioni.Dipendenti)(Cartella).SaveOrariResidui(1, New List(Of OrarioResiduoClass) From {New OrarioResiduoClass With {.DataDa = #1/1/2027#, .DataA = #12/31/2027#, .OrarioCodice = 3, .Giorni = 4}})
+        SuUi(Sub()
+            Quando(Of Ricerca.Dipendenti)(AddressOf Conferma)
+            Dim Modulo = ApriAnagrafica(Cartella)
+            Assert.Equal("Rinnovo patente", Cella(Gr(Modulo, "gridScadenze"), 0, "Nota"))
+            Premi(Modulo, "SALVA")
+        End Sub)
+        Assert.Single(Gestione(Of Configurazioni.Dipendenti)(Cartella).LoadOrariResidui(1))
     End Sub
 
     <Fact>
@@ -272,6 +284,30 @@ Public Class OrariTests
         End Sub)
         Assert.Equal({"1:01.01-31.03 2:01.04-30.06 3:01.07-30.09", "1:01.02-10.02 2:11.02-20.02"}, Periodi.ToArray)
         Assert.Equal({"3 15 0 0", "4 0 7 45"}, Residui.Select(Function(r) String.Join(" ", r.OrarioCodice, r.Giorni * 10, r.Ore, r.Minuti)).ToArray)
+        ' A yearly repetition from 1 July to 31 December gives no period: OK does nothing and the
+        ' balances handed in stay. In the list, a balance of a schedule with no residual (2) takes
+        ' no other schedule's columns.
+        Dim Tenuti As New List(Of OrarioResiduoClass) From {New OrarioResiduoClass With {.DataDa = #7/1/2024#, .DataA = #12/31/2024#, .OrarioCodice = 3, .Giorni = 4},
+                                                            New OrarioResiduoClass With {.DataDa = #7/1/2024#, .DataA = #12/31/2024#, .OrarioCodice = 2, .Ore = 9}}
+        Dim Esiti As New List(Of String)
+        SuUi(Sub()
+            Dim Impostazioni As New ConfigurazioniSoftware(Cartella)
+            Dim Orari = New OrariConfigurazione With {.ConfigurazioniSoftware = Impostazioni}.Load("", True, False, False, False)
+            Dim F As New OrarioResiduoGestione With {.ConfigurazioniSoftware = Impostazioni, .OrariConfiguratiInArchivio = Orari, .RowResidui = Tenuti}
+            Quando(Of OrarioResiduoGestione)(Sub(p)
+                                                 Periodo(p, Nothing, Nothing, 1, 2, 1, 0, 0)
+                                                 Clicca(p, "Annulla")
+                                             End Sub)
+            F.ShowDialog()
+            Esiti.Add(F.HasSaved & " " & Tenuti.Count)
+            Quando(Of OrariResidui)(Sub(d)
+                                        Esiti.Add(Cella(Gr(d, "gridGestione"), 0, "Giorni_0"))
+                                        Clicca(d, "Annulla")
+                                    End Sub)
+            Dim Elenco As New OrariResidui With {.ConfigurazioniSoftware = Impostazioni, .OrariConfiguratiInArchivio = Orari, .OrariResiduiList = Tenuti}
+            Elenco.ShowDialog()
+        End Sub)
+        Assert.Equal({"False 2", "4"}, Esiti.ToArray)
     End Sub
 
     Private Shared Function Cr(Dipendente As Integer, ID As Integer, Dal As Date, Orario As Integer, Costo As Double, Ricavo As Double) As CostoRicavoClass
