@@ -471,7 +471,6 @@ Public Class OrariResidui
 
         Me.dtGestione.Rows.Clear()
 
-        c = 0
         For Each OrarioID As Double In Me.OrariResidui_Grid.Keys
             dr = Me.dtGestione.Rows.Add
             dr.Item("ID") = OrarioID
