@@ -88,7 +88,7 @@ Public Class Anagrafica
     ''' Hour configurations loaded with True as the second Load argument; they are only handed to
     ''' the residual-hours dialog as the choices it offers.
     ''' </summary>
-    Private OrariWithResiudo_ConfiguratiInArchivio As New List(Of Configurazioni.OrarioConfigurazioneClass)
+    Private OrariWithResiduo_ConfiguratiInArchivio As New List(Of Configurazioni.OrarioConfigurazioneClass)
     Private ReadOnly btnOreResidui As New Configurazioni.MyButton(1)
     ''' <summary>
     ''' Residual hours of the current employee. AggiornaGrid replaces it with the stored ones, and
@@ -167,8 +167,7 @@ Public Class Anagrafica
     ''' <summary>
     ''' Starts True, but DefinizioneGrid resets it and sets it back only when at least one hour
     ''' column is created. Afterwards it decides where panelOrariAltro goes and whether the hours
-    ''' grid is visible. It also decides whether AggiornaGrid loads standard hours, residual hours
-    ''' and reminders.
+    ''' grid is visible. It also decides whether AggiornaGrid loads standard hours.
     ''' </summary>
     Private DefinisciOrariStandard As Boolean = True
     Private ReadOnly GestioneOrariConfigurazione As New Configurazioni.OrariConfigurazione
@@ -256,7 +255,7 @@ Public Class Anagrafica
         AddHandler cmbTipoAssunzione.SelectedIndexChanged, AddressOf cmbTipoAssunzione_SelectedIndexChanged
         AddHandler btnOreImporti.Click, AddressOf btnOreImporti_Click
         AddHandler btnOreResidui.Click, AddressOf btnOreResidui_Click
-        AddHandler txtDataLicenziamento.ValueChanged, AddressOf txtDate_Selecting
+        AddHandler txtDataLicenziamento.ValueChanged, AddressOf txtDate_ValueChanged
         AddHandler gridScadenze.BeforeColUpdate, AddressOf gridScadenze_BeforeColUpdate
         AddHandler gridScadenze.ButtonClick, AddressOf gridScadenze_ButtonClick
         AddHandler btnAnnulla.Click, AddressOf btnAnnulla_Click
@@ -795,7 +794,7 @@ Public Class Anagrafica
         panelOrariAltro.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.Controls.Add(panelOrariAltro)
 
-        OrariWithResiudo_ConfiguratiInArchivio = GestioneOrariConfigurazione.Load(String.Empty, True, False, False, False)
+        OrariWithResiduo_ConfiguratiInArchivio = GestioneOrariConfigurazione.Load(String.Empty, True, False, False, False)
 
         'OreResidui
         btnOreResidui.PosizioneRiga = 1
@@ -1198,8 +1197,8 @@ Public Class Anagrafica
 
         Dim Inizio As Integer = 0
         Dim Larghezza As Integer = 40
-        Dim Range_CollGrid_OreMinuti As New List(Of Configurazioni.MyDataGridNumericColumn)
-        Dim Range_CollGrid_Importi As New List(Of Configurazioni.MyDataGridNumericColumn)
+        Dim Range_CollGrid_Ore As New List(Of Configurazioni.MyDataGridNumericColumn)
+        Dim Range_CollGrid_Minuti As New List(Of Configurazioni.MyDataGridNumericColumn)
 
         gridOreStandard.Visible = False
 
@@ -1274,7 +1273,7 @@ Public Class Anagrafica
                             ' holds the day column.
                             .Split = Inizio + 1
                         End With
-                        Range_CollGrid_OreMinuti.Add(colOre)
+                        Range_CollGrid_Ore.Add(colOre)
 
                         Dim colMinuti As New Configurazioni.MyDataGridNumericColumn
                         With colMinuti
@@ -1287,7 +1286,7 @@ Public Class Anagrafica
                         ' Minute columns are kept in a separate list. After the loop all hour
                         ' columns are added to the grid first, then all minute columns, each
                         ' setting the scroll bar of the split it names.
-                        Range_CollGrid_Importi.Add(colMinuti)
+                        Range_CollGrid_Minuti.Add(colMinuti)
 
                         Inizio += 1
                         With gridOreStandard
@@ -1328,14 +1327,14 @@ Public Class Anagrafica
             .Columns.Add(gridOreStandard_colGiorno)
 
 
-            For Each col_OreMinuti As Configurazioni.MyDataGridNumericColumn In Range_CollGrid_OreMinuti
-                .Columns.Add(col_OreMinuti)
-                .Splits(col_OreMinuti.Split).HScrollBar.Style = gridOreStandard.HScrollBar.Style
+            For Each col_Ore As Configurazioni.MyDataGridNumericColumn In Range_CollGrid_Ore
+                .Columns.Add(col_Ore)
+                .Splits(col_Ore.Split).HScrollBar.Style = gridOreStandard.HScrollBar.Style
             Next
 
-            For Each col_Importi As Configurazioni.MyDataGridNumericColumn In Range_CollGrid_Importi
-                .Columns.Add(col_Importi)
-                .Splits(col_Importi.Split).HScrollBar.Style = gridOreStandard.HScrollBar.Style
+            For Each col_Minuti As Configurazioni.MyDataGridNumericColumn In Range_CollGrid_Minuti
+                .Columns.Add(col_Minuti)
+                .Splits(col_Minuti.Split).HScrollBar.Style = gridOreStandard.HScrollBar.Style
             Next
         End With
 
@@ -1371,23 +1370,23 @@ Public Class Anagrafica
         End With
         ' Check-box display for DaSegnalare: the string "True" shows the ON image, "False" the OFF
         ' image, and "Null" (VariantType.Null's name) shows nothing.
-        Dim vi, vo, vn As C1.Win.C1TrueDBGrid.ValueItem
-        vi = New C1.Win.C1TrueDBGrid.ValueItem
-        vo = New C1.Win.C1TrueDBGrid.ValueItem
-        vn = New C1.Win.C1TrueDBGrid.ValueItem
-        vi.Value = VariantType.Null.ToString
-        vi.DisplayValue = Nothing
-        vo.Value = True.ToString
-        vo.DisplayValue = ConfigurazioniSoftware.imlCheck.Images.Item("ON")
-        vn.Value = False.ToString
-        vn.DisplayValue = ConfigurazioniSoftware.imlCheck.Images.Item("OFF")
+        Dim viNull, viOn, viOff As C1.Win.C1TrueDBGrid.ValueItem
+        viNull = New C1.Win.C1TrueDBGrid.ValueItem
+        viOn = New C1.Win.C1TrueDBGrid.ValueItem
+        viOff = New C1.Win.C1TrueDBGrid.ValueItem
+        viNull.Value = VariantType.Null.ToString
+        viNull.DisplayValue = Nothing
+        viOn.Value = True.ToString
+        viOn.DisplayValue = ConfigurazioniSoftware.imlCheck.Images.Item("ON")
+        viOff.Value = False.ToString
+        viOff.DisplayValue = ConfigurazioniSoftware.imlCheck.Images.Item("OFF")
         With gridScadenze_colDaSegnalare
             .IndiceDescrizione = 740
             .DataField = "DaSegnalare"
             .Width = 80 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
-            .ValueItems.Values.Add(vi)
-            .ValueItems.Values.Add(vo)
-            .ValueItems.Values.Add(vn)
+            .ValueItems.Values.Add(viNull)
+            .ValueItems.Values.Add(viOn)
+            .ValueItems.Values.Add(viOff)
         End With
         ' Hidden flag column; it backs the "NOT Elimina" filter of the view the grid is bound to.
         With gridScadenze_colElimina
@@ -1706,7 +1705,7 @@ Public Class Anagrafica
 
             If .bSeleziona Then
                 If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = CType(.ScannedImage, Image)
+                picFoto.Image = .ScannedImage
                 txtFoto.Text = FunzioniFiles.File.GetValidName(.FileName) & ".jpg"
                 .ScannedImage.Save(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text)
                 bModifica = True
@@ -1789,7 +1788,7 @@ Public Class Anagrafica
     ''' Any change of the dismissal date switches the picker back to the short date format, ending
     ''' the NoDataValue display set by AggiornaGrid and SALVA.
     ''' </summary>
-    Private Sub txtDate_Selecting(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtDate_ValueChanged(ByVal sender As Object, ByVal e As EventArgs)
         CType(sender, Configurazioni.MyDateBox).Format = DateTimePickerFormat.Short
     End Sub
 
@@ -1847,7 +1846,7 @@ Public Class Anagrafica
                     Dim lstCampiReport_Foglio As New List(Of Reports.clsCampoReport)
                     ' Report layout: a label-only heading, the photo as an image field, then each
                     ' archive field with its localized label index.
-                    Dim dc_LabelAndValue As Reports.clsCampoReport = New Reports.clsCampoReport
+                    Dim dc_LabelAndValue As Reports.clsCampoReport
 
                     'dati Anagrafici
                     dc_LabelAndValue = New Reports.clsCampoReport()
@@ -2079,8 +2078,8 @@ Public Class Anagrafica
                                     giorno = DirectCast(rowGriglia.Item("Giorno"), Integer)
                                 Case "giornodescrizione"
                                 Case Else
-                                    Dim rowGrid As New Configurazioni.OrarioStandardClass
-                                    With rowGrid
+                                    Dim OrarioStandard As New Configurazioni.OrarioStandardClass
+                                    With OrarioStandard
                                         .DipendenteCodice = Integer.Parse(txtCodice.Text)
                                         .CodiceOrario = Integer.Parse(col.ColumnName.Split("_"c)(2))
                                         .CommessaCodice = Integer.Parse(col.ColumnName.Split("_"c)(1))
@@ -2095,7 +2094,7 @@ Public Class Anagrafica
                                                 End If
                                             End If
 
-                                            If (.Ore > 0) OrElse (.Minuti > 0) Then ListaOreStandard.Add(rowGrid)
+                                            If (.Ore > 0) OrElse (.Minuti > 0) Then ListaOreStandard.Add(OrarioStandard)
                                         End If
                                     End With
 
@@ -2111,7 +2110,7 @@ Public Class Anagrafica
 
                     'Costi e ricavi
                     Dim Lista As New List(Of Configurazioni.CostoRicavoClass)
-                    Dim ItemSave As New Configurazioni.CostoRicavoClass
+                    Dim ItemSave As Configurazioni.CostoRicavoClass
                     Dim HasSalva As Boolean
 
                     With dtCostiRicavi
@@ -2499,7 +2498,7 @@ Public Class Anagrafica
             .OrariResiduiList = OrariResiduiList
 
             'definisce le ore con residuo disponibili
-            .OrariConfiguratiInArchivio = OrariWithResiudo_ConfiguratiInArchivio
+            .OrariConfiguratiInArchivio = OrariWithResiduo_ConfiguratiInArchivio
 
 
             .ShowDialog()
