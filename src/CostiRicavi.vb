@@ -293,7 +293,7 @@ Public Class CostiRicavi
 			.Split = Me.gridGestione.Splits.ColCount
 		End With
 
-		With CType(Me.gridGestione_colDelete, Configurazioni.MyDataGridTextColumn)
+		With Me.gridGestione_colDelete
 			.Allineamento = Configurazioni.MyDataGridTextColumn.valAllineamento.Centro
 			.ButtonStyle = True
 			.Locked = True
@@ -347,8 +347,8 @@ Public Class CostiRicavi
 			.Splits(gridGestione_colEdit.Split).DisplayColumns(Me.gridGestione_colEdit).ButtonAlways = True
 			.Splits(gridGestione_colEdit.Split).DisplayColumns(Me.gridGestione_colEdit).Style.ForegroundImage = Me.ConfigurazioniSoftware.imlStandard.Images("APRI")
 
-			.Splits(CType(Me.gridGestione_colDelete, Configurazioni.MyDataGridTextColumn).Split).DisplayColumns(Me.gridGestione_colDelete).ButtonAlways = True
-			.Splits(CType(Me.gridGestione_colDelete, Configurazioni.MyDataGridTextColumn).Split).DisplayColumns(Me.gridGestione_colDelete).Style.ForegroundImage = Me.ConfigurazioniSoftware.imlStandard.Images("ELIMINA")
+			.Splits(Me.gridGestione_colDelete.Split).DisplayColumns(Me.gridGestione_colDelete).ButtonAlways = True
+			.Splits(Me.gridGestione_colDelete.Split).DisplayColumns(Me.gridGestione_colDelete).Style.ForegroundImage = Me.ConfigurazioniSoftware.imlStandard.Images("ELIMINA")
 
 		End With
 		Me.Controls.Add(Me.gridGestione)
@@ -362,12 +362,12 @@ Public Class CostiRicavi
 
 	Private Sub gridGestione_ButtonClick(sender As Object, e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles gridGestione.ButtonClick
 		If e.Column.DataColumn Is Me.gridGestione_colEdit Then
-			'passo all'apertura del configuratore dell'orario
+			'passo all'apertura della gestione del costo/ricavo
 			Me.CostoRicavoOpen(Me.gridGestione_colID.Value)
 
 		ElseIf e.Column.DataColumn Is Me.gridGestione_colDelete Then
 			'---sono nella colonna di cancellazione di una riga, pertanto cancello il record
-			Dim bMarqueeStyle As MarqueeEnum = Me.gridGestione.MarqueeStyle   'salvo l'opzione di Marquee attuale
+			Dim MarqueeStyleOriginale As MarqueeEnum = Me.gridGestione.MarqueeStyle   'salvo l'opzione di Marquee attuale
 			' Highlights the whole row while the confirmation is open, so the user sees which
 			' entry will be removed. The earlier style is restored whatever the answer.
 			Me.gridGestione.MarqueeStyle = MarqueeEnum.HighlightRow
@@ -380,7 +380,7 @@ Public Class CostiRicavi
 				'cancello il record
 				Me.gridGestione_colElimina.Value = True
 			End If
-			Me.gridGestione.MarqueeStyle = bMarqueeStyle   'riassegno l'impostazione originale
+			Me.gridGestione.MarqueeStyle = MarqueeStyleOriginale   'riassegno l'impostazione originale
 			' Commits the pending cell edit to the bound row, so the filter applies right away.
 			Me.gridGestione.UpdateData()
 
@@ -445,35 +445,35 @@ Public Class CostiRicavi
 				If dvFiltrato.Count > 0 Then
 					' The first list item carries only the row's start date and job order; the
 					' items after it carry per-schedule rates.
-					Dim ccc As New Configurazioni.CostoRicavoClass
+					Dim CostoRicavo As New Configurazioni.CostoRicavoClass
 					Dim bScrivi As Boolean = False
 					With dvFiltrato
-						ccc.DataDa = CType(.Item(0)("DataDa"), DateTime)
-						ccc.CommessaID = CType(.Item(0)("CommessaID"), Integer)
+						CostoRicavo.DataDa = CType(.Item(0)("DataDa"), DateTime)
+						CostoRicavo.CommessaID = CType(.Item(0)("CommessaID"), Integer)
 					End With
-					fCostoRicavo.CostiRicavi.Add(ccc)
+					fCostoRicavo.CostiRicavi.Add(CostoRicavo)
 
 					For Each dcColonna As DataColumn In dvFiltrato.Table.Columns
 						If dcColonna.ColumnName.StartsWith("Costo") Then
-							ccc = New Configurazioni.CostoRicavoClass
+							CostoRicavo = New Configurazioni.CostoRicavoClass
 							' The schedule ID is the text after the underscore, so Costo_3 gives
 							' OrarioID 3. A suffix that is not an integer makes Integer.Parse
 							' throw.
-							ccc.OrarioID = Integer.Parse(dcColonna.ColumnName.Split("_")(1))
+							CostoRicavo.OrarioID = Integer.Parse(dcColonna.ColumnName.Split("_")(1))
 							bScrivi = False
 
 							' A schedule is passed on only when its cost or revenue is non-null
 							' and greater than zero; zero and empty rates are left out.
-							If Not dvFiltrato.Item(0)("Costo_" & ccc.OrarioID) Is System.DBNull.Value AndAlso CType(dvFiltrato.Item(0)("Costo_" & ccc.OrarioID), Double) > 0 Then
-								ccc.Costo = CType(dvFiltrato.Item(0)("Costo_" & ccc.OrarioID), Double)
+							If Not dvFiltrato.Item(0)("Costo_" & CostoRicavo.OrarioID) Is System.DBNull.Value AndAlso CType(dvFiltrato.Item(0)("Costo_" & CostoRicavo.OrarioID), Double) > 0 Then
+								CostoRicavo.Costo = CType(dvFiltrato.Item(0)("Costo_" & CostoRicavo.OrarioID), Double)
 								bScrivi = True
 							End If
-							If Not dvFiltrato.Item(0)("Ricavo_" & ccc.OrarioID) Is System.DBNull.Value AndAlso CType(dvFiltrato.Item(0)("Ricavo_" & ccc.OrarioID), Double) > 0 Then
-								ccc.Ricavo = CType(dvFiltrato.Item(0)("Ricavo_" & ccc.OrarioID), Double)
+							If Not dvFiltrato.Item(0)("Ricavo_" & CostoRicavo.OrarioID) Is System.DBNull.Value AndAlso CType(dvFiltrato.Item(0)("Ricavo_" & CostoRicavo.OrarioID), Double) > 0 Then
+								CostoRicavo.Ricavo = CType(dvFiltrato.Item(0)("Ricavo_" & CostoRicavo.OrarioID), Double)
 								bScrivi = True
 							End If
 							If bScrivi Then
-								fCostoRicavo.CostiRicavi.Add(ccc)
+								fCostoRicavo.CostiRicavi.Add(CostoRicavo)
 							End If
 
 						End If
@@ -528,9 +528,9 @@ Public Class CostiRicavi
 
 				' Writes each returned item into the Costo_ and Ricavo_ columns named after its
 				' OrarioID.
-				For Each ccc As Configurazioni.CostoRicavoClass In .CostiRicavi
-					drRigaAgg.Item("Costo_" & ccc.OrarioID) = ccc.Costo
-					drRigaAgg.Item("Ricavo_" & ccc.OrarioID) = ccc.Ricavo
+				For Each CostoRicavo As Configurazioni.CostoRicavoClass In .CostiRicavi
+					drRigaAgg.Item("Costo_" & CostoRicavo.OrarioID) = CostoRicavo.Costo
+					drRigaAgg.Item("Ricavo_" & CostoRicavo.OrarioID) = CostoRicavo.Ricavo
 				Next
 
 				' Marks unconfirmed changes, so closing without OK will ask before leaving.

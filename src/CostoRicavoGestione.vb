@@ -143,20 +143,20 @@ Public Class CostoRicavoGestione
         panelAvanzate.PosizioneRiga = txtDataDa.PosizioneRiga
         Me.Controls.Add(panelAvanzate)
 
-        Dim dtTemp As List(Of GenericListClass)
-        Dim genericDtTemp As GenericListClass
+        Dim listComboBox As List(Of GenericListClass)
+        Dim genericClass As GenericListClass
 
         ' Two insertion types: ID 0 hides the job-order combo and ID 1 shows it, through
         ' cmbTipoInserimento_SelectedValueChanged.
-        dtTemp = New List(Of GenericListClass)
-        genericDtTemp = New GenericListClass
-        genericDtTemp.ID = 0
-        genericDtTemp.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(850)
-        dtTemp.Add(genericDtTemp)
-        genericDtTemp = New GenericListClass
-        genericDtTemp.ID = 1
-        genericDtTemp.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(851)
-        dtTemp.Add(genericDtTemp)
+        listComboBox = New List(Of GenericListClass)
+        genericClass = New GenericListClass
+        genericClass.ID = 0
+        genericClass.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(850)
+        listComboBox.Add(genericClass)
+        genericClass = New GenericListClass
+        genericClass.ID = 1
+        genericClass.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(851)
+        listComboBox.Add(genericClass)
 
 
         With cmbTipoInserimento
@@ -169,7 +169,7 @@ Public Class CostoRicavoGestione
         With cmbTipoInserimento
             .DisplayMember = "Descrizione"
             .ValueMember = "ID"
-            .DataSource = dtTemp
+            .DataSource = listComboBox
             .SelectedValue = 0
         End With
 
@@ -233,7 +233,7 @@ Public Class CostoRicavoGestione
 
     Private Sub Form_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Enter is converted into Tab, so pressing Enter moves focus to the next field.
-        If e.KeyChar = Chr(13) Then SendKeys.Send(Chr(9))
+        If e.KeyChar = ChrW(Keys.Enter) Then SendKeys.Send(ChrW(Keys.Tab))
     End Sub
 
     Private Sub Form_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -311,13 +311,13 @@ Public Class CostoRicavoGestione
         ' Column width shrinks as schedules grow: up to 5 gives 60, 6–8 gives 40, 9–10 gives 35,
         ' more than 10 gives 20, then scaled by the screen factor; 7 schedules make fourteen
         ' columns of 40 each.
-        Dim bdwTemp As Integer = 60
+        Dim iLarghezzaColonneOrari As Integer = 60
         If Me.OrariConfiguratiInArchivio.Count > 10 Then
-            bdwTemp = 20
+            iLarghezzaColonneOrari = 20
         ElseIf Me.OrariConfiguratiInArchivio.Count > 8 Then
-            bdwTemp = 35
+            iLarghezzaColonneOrari = 35
         ElseIf Me.OrariConfiguratiInArchivio.Count > 5 Then
-            bdwTemp = 40
+            iLarghezzaColonneOrari = 40
         End If
         ' Definisco tutte le colonne
         '-------------------------------------------
@@ -348,7 +348,7 @@ Public Class CostoRicavoGestione
                 .IndiceDescrizione = 846
                 .DataField = "Costo_" & item.Codice.ToString.Trim
                 .Definisci_Limiti(99999, 0, 2)
-                .Width = bdwTemp * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
+                .Width = iLarghezzaColonneOrari * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
                 ' Schedule n, counted from 1, gets split n for both of its columns; split 0,
                 ' present from the start, receives only the hidden ID column.
                 .Split = indice + 1
@@ -360,7 +360,7 @@ Public Class CostoRicavoGestione
                 .IndiceDescrizione = 847
                 .DataField = "Ricavo_" & item.Codice.ToString.Trim
                 .Definisci_Limiti(99999, 0, 2)
-                .Width = bdwTemp * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
+                .Width = iLarghezzaColonneOrari * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
                 .Split = indice + 1
             End With
             gridOrari_coColonneRicavo.Add(dcRicavoTemp)
@@ -450,7 +450,7 @@ Public Class CostoRicavoGestione
         Me.dtOrari.AcceptChanges()
         Dim rowTemp As DataRow = Me.dtOrari.Rows(0)
         Me.CostiRicavi = New List(Of CostoRicavoClass)
-        Dim crTemp As New CostoRicavoClass
+        Dim crTemp As CostoRicavoClass
         Dim controlloCostoRicavoInserito As Boolean = False
         ' Only Costo_ columns start a pass, and each pass reads both cells of its schedule, so a
         ' schedule yields at most one entry; the ID and Ricavo columns are passed over.
