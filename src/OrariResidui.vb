@@ -190,7 +190,7 @@ Public Class OrariResidui
 
         ' Runs after all controls are added, because it sizes the form from the grid and button
         ' positions.
-        ConfiguraOggetti() 'RIDEFINISCI TUTTO QUELLO CHE NON Ã¨ CONGEGNALATO ALLE 2 PROCEDURE
+        ConfiguraOggetti() 'RIDEFINISCI TUTTO QUELLO CHE NON è CONGEGNALATO ALLE 2 PROCEDURE
         Me.Visible = True 'RIMOSTRO IL FORM
 
     End Sub
@@ -283,13 +283,13 @@ Public Class OrariResidui
         ' Column width shrinks as schedules are added: up to 5 gives 60, 6 to 8 gives 40, 9 or 10
         ' gives 35, and more than 10 gives 20. Day columns use twice the width, so with 7
         ' schedules they are 80 and hour or minute columns are 40, before the screen factor.
-        Dim Width As Integer = 60
+        Dim iLarghezzaColonneOrari As Integer = 60
         If Me.OrariConfiguratiInArchivio.Count > 10 Then
-            Width = 20
+            iLarghezzaColonneOrari = 20
         ElseIf Me.OrariConfiguratiInArchivio.Count > 8 Then
-            Width = 35
+            iLarghezzaColonneOrari = 35
         ElseIf Me.OrariConfiguratiInArchivio.Count > 5 Then
-            Width = 40
+            iLarghezzaColonneOrari = 40
         End If
 
         ' c is the zero-based schedule position, and that schedule's columns go to split c + 1
@@ -300,15 +300,15 @@ Public Class OrariResidui
             .Splits(0).Caption = " "
 
         End With
+        Dim OrarioCodiceColList As New List(Of MyDataGridNumericColumn)
         Dim GiorniColList As New List(Of MyDataGridNumericColumn)
         Dim OreColList As New List(Of MyDataGridNumericColumn)
         Dim MinutiColList As New List(Of MyDataGridNumericColumn)
-        Dim GiorniColOrariList As New List(Of MyDataGridNumericColumn)
 
-        For Each Codice As OrarioConfigurazioneClass In Me.OrariConfiguratiInArchivio
+        For Each Orario As OrarioConfigurazioneClass In Me.OrariConfiguratiInArchivio
             ' Schedule codes must be unique in OrariConfiguratiInArchivio, since Dictionary.Add
             ' throws on a repeated key.
-            Me.OrariConfiguratiList.Add(Codice.Codice, c)
+            Me.OrariConfiguratiList.Add(Orario.Codice, c)
             With Me.dtGestione
                 With .Columns
                     ' Four columns per schedule, named by position. For example, the third
@@ -325,49 +325,49 @@ Public Class OrariResidui
                 .DataField = "OrarioCodice_" & c.ToString.Trim
                 .Visibile = False
             End With
-            GiorniColList.Add(obColOrario)
+            OrarioCodiceColList.Add(obColOrario)
             Dim obColGiorno As New MyDataGridNumericColumn
             With obColGiorno
                 ' A schedule with a day definition shows only its days column, at double width.
                 ' Any other schedule shows only hours and minutes. Every column is locked, so
                 ' values change only through the edit dialog.
-                If Codice.HasGiorniDefinition Then
+                If Orario.HasGiorniDefinition Then
                     .IndiceDescrizione = 724
                     .DataField = "Giorni_" & c.ToString.Trim
-                    .Width = Width * 2 * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
+                    .Width = iLarghezzaColonneOrari * 2 * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
                     .Split = c + 1
                     .Locked = True
                 Else
                     .Visibile = False
                 End If
             End With
-            OreColList.Add(obColGiorno)
+            GiorniColList.Add(obColGiorno)
             Dim obColOre As New MyDataGridNumericColumn
             With obColOre
-                If Codice.HasGiorniDefinition = False Then
+                If Orario.HasGiorniDefinition = False Then
                     .IndiceDescrizione = 701
                     .DataField = "Ore_" & c.ToString.Trim
-                    .Width = Width * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
+                    .Width = iLarghezzaColonneOrari * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
                     .Split = c + 1
                     .Locked = True
                 Else
                     .Visibile = False
                 End If
             End With
-            MinutiColList.Add(obColOre)
+            OreColList.Add(obColOre)
             Dim obColMinuti As New MyDataGridNumericColumn
             With obColMinuti
-                If Codice.HasGiorniDefinition = False Then
+                If Orario.HasGiorniDefinition = False Then
                     .IndiceDescrizione = 702
                     .DataField = "Minuti_" & c.ToString.Trim
-                    .Width = Width * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
+                    .Width = iLarghezzaColonneOrari * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
                     .Split = c + 1
                     .Locked = True
                 Else
                     .Visibile = False
                 End If
             End With
-            GiorniColOrariList.Add(obColMinuti)
+            MinutiColList.Add(obColMinuti)
 
             ' c is incremented before the split is inserted, so the new split's index equals the c
             ' + 1 used above. The first schedule, with c = 0, fills split 1, and then split 1 is
@@ -375,7 +375,7 @@ Public Class OrariResidui
             c += 1
             Me.gridGestione.InsertHorizontalSplit(c)
             Me.gridGestione.Splits(c).CaptionStyle.HorizontalAlignment = C1.Win.C1TrueDBGrid.AlignHorzEnum.Center
-            Me.gridGestione.Splits(c).Caption = Codice.Descrizione
+            Me.gridGestione.Splits(c).Caption = Orario.Descrizione
         Next
 
         With Me.gridGestione_colID
@@ -430,20 +430,20 @@ Public Class OrariResidui
             .Columns.Add(Me.gridGestione_colID)
             .Columns.Add(Me.gridGestione_colDataDa)
             .Columns.Add(Me.gridGestione_colDataA)
+            For Each colOrarioCodice As MyDataGridNumericColumn In OrarioCodiceColList
+                .Columns.Add(colOrarioCodice)
+            Next
             For Each colGiorni As MyDataGridNumericColumn In GiorniColList
                 .Columns.Add(colGiorni)
+                .Splits(colGiorni.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             For Each colOre As MyDataGridNumericColumn In OreColList
                 .Columns.Add(colOre)
                 .Splits(colOre.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
-            For Each ColMinuti As MyDataGridNumericColumn In MinutiColList
-                .Columns.Add(ColMinuti)
-                .Splits(ColMinuti.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
-            Next
-            For Each ColGioOrari As MyDataGridNumericColumn In GiorniColOrariList
-                .Columns.Add(ColGioOrari)
-                .Splits(ColGioOrari.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+            For Each colMinuti As MyDataGridNumericColumn In MinutiColList
+                .Columns.Add(colMinuti)
+                .Splits(colMinuti.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             .Columns.Add(Me.gridGestione_colEdit)
             .Columns.Add(Me.gridGestione_colDelete)
@@ -471,12 +471,12 @@ Public Class OrariResidui
 
         Me.dtGestione.Rows.Clear()
 
-        For Each OrarioID As Double In Me.OrariResidui_Grid.Keys
+        For Each RigaID As Double In Me.OrariResidui_Grid.Keys
             dr = Me.dtGestione.Rows.Add
-            dr.Item("ID") = OrarioID
-            dr.Item("DataDa") = Me.OrariResidui_Grid(OrarioID).Item(0).DataDa
-            dr.Item("DataA") = Me.OrariResidui_Grid(OrarioID).Item(0).DataA
-            For Each Riga As OrarioResiduoClass In Me.OrariResidui_Grid(OrarioID)
+            dr.Item("ID") = RigaID
+            dr.Item("DataDa") = Me.OrariResidui_Grid(RigaID).Item(0).DataDa
+            dr.Item("DataA") = Me.OrariResidui_Grid(RigaID).Item(0).DataA
+            For Each Riga As OrarioResiduoClass In Me.OrariResidui_Grid(RigaID)
                 ' Linear lookup of the balance's schedule position among the configured codes; a
                 ' balance of a schedule no longer configured has no columns and is not shown.
                 c = -1
@@ -536,10 +536,10 @@ Public Class OrariResidui
     ''' </summary>
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         Me.OrariResiduiList.Clear()
-        For Each Residuo As Double In Me.OrariResidui_Grid.Keys
-            For Each Lista As OrarioResiduoClass In Me.OrariResidui_Grid.Item(Residuo)
-                If Lista.Giorni > 0 OrElse Lista.Ore > 0 OrElse Lista.Minuti > 0 Then
-                    Me.OrariResiduiList.Add(Lista)
+        For Each RigaID As Double In Me.OrariResidui_Grid.Keys
+            For Each Residuo As OrarioResiduoClass In Me.OrariResidui_Grid.Item(RigaID)
+                If Residuo.Giorni > 0 OrElse Residuo.Ore > 0 OrElse Residuo.Minuti > 0 Then
+                    Me.OrariResiduiList.Add(Residuo)
                 End If
             Next
         Next
