@@ -340,7 +340,7 @@ Public Class OrarioResiduoGestione
         Dim colIndex As Integer = 0
         ' Created before any per-type column exists; its cells are filled as the columns are added
         ' in the loop below.
-        Dim tmpDataRowOrari As DataRow = Me.dtOrari.Rows.Add()
+        Dim rowOrari As DataRow = Me.dtOrari.Rows.Add()
         Dim gridOrari_colOrarioCodice_collection As New List(Of MyDataGridNumericColumn)
         Dim gridOrari_colGiorni_collection As New List(Of MyDataGridNumericColumn)
         Dim gridOrari_colOre_collection As New List(Of MyDataGridNumericColumn)
@@ -355,17 +355,17 @@ Public Class OrarioResiduoGestione
             Me.dtOrari.Columns.Add("Ore_" & colIndex.ToString.Trim, GetType(Integer))
             Me.dtOrari.Columns.Add("Minuti_" & colIndex.ToString.Trim, GetType(Integer))
 
-            tmpDataRowOrari("OrarioCodice_" & colIndex.ToString.Trim) = singleOrario.Codice
-            tmpDataRowOrari("Giorni_" & colIndex.ToString.Trim) = 0
-            tmpDataRowOrari("Ore_" & colIndex.ToString.Trim) = 0
-            tmpDataRowOrari("Minuti_" & colIndex.ToString.Trim) = 0
+            rowOrari("OrarioCodice_" & colIndex.ToString.Trim) = singleOrario.Codice
+            rowOrari("Giorni_" & colIndex.ToString.Trim) = 0
+            rowOrari("Ore_" & colIndex.ToString.Trim) = 0
+            rowOrari("Minuti_" & colIndex.ToString.Trim) = 0
 
             ' Only the first balance whose OrarioCodice matches is copied into the row.
             For Each residuo As OrarioResiduoClass In Me.RowResidui
                 If singleOrario.Codice = residuo.OrarioCodice Then
-                    tmpDataRowOrari("Giorni_" & colIndex.ToString.Trim) = residuo.Giorni
-                    tmpDataRowOrari("Ore_" & colIndex.ToString.Trim) = residuo.Ore
-                    tmpDataRowOrari("Minuti_" & colIndex.ToString.Trim) = residuo.Minuti
+                    rowOrari("Giorni_" & colIndex.ToString.Trim) = residuo.Giorni
+                    rowOrari("Ore_" & colIndex.ToString.Trim) = residuo.Ore
+                    rowOrari("Minuti_" & colIndex.ToString.Trim) = residuo.Minuti
                     Exit For
                 End If
             Next
@@ -533,7 +533,7 @@ Public Class OrarioResiduoGestione
             Else
                 Dim dateDa As Date = Me.txtDataDa.Value.Date
                 Dim dateA As Date = Me.txtDataA.Value.Date
-                Dim dayCounter As Integer
+                Dim giornoInizio As Integer
                 addDate = dateDa
                 ' Each pass turns the current start into a period ending the day before the next
                 ' start. From 1 January to 31 December every 1 month, the periods are 1–31
@@ -541,16 +541,16 @@ Public Class OrarioResiduoGestione
                 ' stops because the next start, 1 January, is past the end date.
                 While addDate <= dateA
                     If addDate >= dateDa Then
-                        dayCounter = addDate.Day
+                        giornoInizio = addDate.Day
                         If addDate.Month = dateDa.Month AndAlso addDate.Day > Date.DaysInMonth(dateDa.Year, dateDa.Month) Then
-                            dayCounter = Date.DaysInMonth(dateDa.Year, dateDa.Month)
+                            giornoInizio = Date.DaysInMonth(dateDa.Year, dateDa.Month)
                         ElseIf addDate.Month = dateA.Month AndAlso addDate.Day > Date.DaysInMonth(dateA.Year, dateA.Month) Then
-                            dayCounter = Date.DaysInMonth(dateA.Year, dateA.Month)
+                            giornoInizio = Date.DaysInMonth(dateA.Year, dateA.Month)
                         End If
                     End If
-                    ' The period start is built from addDate's year and month with dayCounter as
+                    ' The period start is built from addDate's year and month with giornoInizio as
                     ' the day.
-                    Dim dateDaInserimento As Date = New Date(addDate.Year, addDate.Month, dayCounter, New System.Globalization.GregorianCalendar())
+                    Dim dateDaInserimento As Date = New Date(addDate.Year, addDate.Month, giornoInizio, New System.Globalization.GregorianCalendar())
 
                     ' DateAdd keeps month ends valid: from 31 January plus one month gives 29
                     ' February in 2024, so that period runs 31 January–28 February and the next
