@@ -83,20 +83,20 @@ Public Class StampaParametri
         ' for example, the first entry requests "TipoAssunzione,Cognome, Nome".
         Dim lst As New List(Of Configurazioni.GenericListClass)
 
-        Dim ErrGenericListClass As New Configurazioni.GenericListClass
-        ErrGenericListClass.Key = "Cognome, Nome"
-        ErrGenericListClass.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(816)
-        lst.Add(ErrGenericListClass)
+        Dim VoceOrdinamento As New Configurazioni.GenericListClass
+        VoceOrdinamento.Key = "Cognome, Nome"
+        VoceOrdinamento.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(816)
+        lst.Add(VoceOrdinamento)
 
-        ErrGenericListClass = New Configurazioni.GenericListClass
-        ErrGenericListClass.Key = "DataAssunzione"
-        ErrGenericListClass.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(754)
-        lst.Add(ErrGenericListClass)
+        VoceOrdinamento = New Configurazioni.GenericListClass
+        VoceOrdinamento.Key = "DataAssunzione"
+        VoceOrdinamento.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(754)
+        lst.Add(VoceOrdinamento)
 
-        ErrGenericListClass = New Configurazioni.GenericListClass
-        ErrGenericListClass.Key = "Codice"
-        ErrGenericListClass.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(50)
-        lst.Add(ErrGenericListClass)
+        VoceOrdinamento = New Configurazioni.GenericListClass
+        VoceOrdinamento.Key = "Codice"
+        VoceOrdinamento.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(50)
+        lst.Add(VoceOrdinamento)
 
         With cmbOrdinamento
             .PosizioneRiga = lblOrdinamento.PosizioneRiga
@@ -128,9 +128,9 @@ Public Class StampaParametri
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Visible = False
             .Items.Add(String.Empty)
-            Dim FilesImpExp() As String = IO.Directory.GetFiles(ConfigurazioniSoftware.PercorsoFilesLoghi)
-            For Each sFiles In FilesImpExp
-                .Items.Add(IO.Path.GetFileName(sFiles))
+            Dim FilesLoghi() As String = IO.Directory.GetFiles(ConfigurazioniSoftware.PercorsoFilesLoghi)
+            For Each sFile In FilesLoghi
+                .Items.Add(IO.Path.GetFileName(sFile))
             Next
         End With
         Me.Controls.Add(Me.cmbLogoFirma)
@@ -157,10 +157,10 @@ Public Class StampaParametri
             ' file that is not in the folder; the saved name is selected only when a file with
             ' exactly that name is found.
             .Items.Add(String.Empty)
-            Dim FilesImpExp() As String = IO.Directory.GetFiles(ConfigurazioniSoftware.PercorsoFilesDoc)
-            For Each sFiles In FilesImpExp
-                .Items.Add(IO.Path.GetFileName(sFiles))
-                If ConfigurazioniSoftware.CurrentOptions.DipendentiTesserino_Template = IO.Path.GetFileName(sFiles) Then
+            Dim FilesTemplate() As String = IO.Directory.GetFiles(ConfigurazioniSoftware.PercorsoFilesDoc)
+            For Each sFile In FilesTemplate
+                .Items.Add(IO.Path.GetFileName(sFile))
+                If ConfigurazioniSoftware.CurrentOptions.DipendentiTesserino_Template = IO.Path.GetFileName(sFile) Then
                     .Text = ConfigurazioniSoftware.CurrentOptions.DipendentiTesserino_Template
                 End If
             Next
@@ -251,7 +251,7 @@ Public Class StampaParametri
 
         Me.lblPath.Top = Me.tvwDipendenti.Top + Me.tvwDipendenti.Height + 10 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
         ' This centres the text box vertically on the label: with a label 23 high and a box 20
-        ' high the offset is 1.5, which becomes 2 when stored in the Integer Top.
+        ' high the offset is 1.5, and the sum is rounded to even when stored in the Integer Top.
         Me.txtPath.Top = Me.lblPath.Top + (Me.lblPath.Height - Me.txtPath.Height) / 2
         Me.btnPath.Top = Me.lblPath.Top + (Me.lblPath.Height - Me.btnPath.Height) / 2
 
