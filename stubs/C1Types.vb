@@ -43,13 +43,13 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property DisplayValue As Object
     End Class
 
-    Public Class ValueItemSettings
+    Public Class ValueItems
         Public ReadOnly Property Values As New List(Of ValueItem)
         Public Property Presentation As PresentationEnum = PresentationEnum.Normal
     End Class
 
     ''' <summary>Cell or caption style: the image drawn in a button cell and the alignment.</summary>
-    Public Class GridStyle
+    Public Class Style
         Public Property ForegroundImage As Image
         Public Property HorizontalAlignment As AlignHorzEnum = AlignHorzEnum.General
     End Class
@@ -86,7 +86,7 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property NumberFormat As String = ""
         ''' <summary>Maximum text length while editing; 0 for none.</summary>
         Public Property DataWidth As Integer
-        Public ReadOnly Property ValueItems As New ValueItemSettings
+        Public ReadOnly Property ValueItems As New ValueItems
 
         ''' <summary>The text of this column in the current row, as being edited.</summary>
         Public ReadOnly Property Text As String
@@ -140,7 +140,7 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property Locked As Boolean
         Public Property Button As Boolean
         Public Property ButtonAlways As Boolean
-        Public ReadOnly Property Style As New GridStyle
+        Public ReadOnly Property Style As New Style
     End Class
 
     ''' <summary>One display column per column of the grid, made when first asked for.</summary>
@@ -196,7 +196,7 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
-        Public ReadOnly Property CaptionStyle As New GridStyle
+        Public ReadOnly Property CaptionStyle As New Style
         Public ReadOnly Property ColumnCaptionHeight As Integer
             Get
                 Return _owner.Grid.ColumnHeadersHeight
