@@ -144,7 +144,7 @@ Public Class ConfigurazioniSoftware
     ''' </summary>
     Public Shared Sub ApriConVisualizzatore(ByVal Percorso As String)
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            Process.Start("xdg-open", ChrW(34) & Percorso & ChrW(34))
+            Process.Start("xdg-open", ControlChars.Quote & Percorso & ControlChars.Quote)
         Else
             Process.Start(New ProcessStartInfo(Percorso) With {.UseShellExecute = True})
         End If
