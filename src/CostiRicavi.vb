@@ -211,8 +211,6 @@ Public Class CostiRicavi
 		Me.gridGestione.Splits(0).CaptionStyle.HorizontalAlignment = AlignHorzEnum.Center
 		Me.gridGestione.Splits(0).Caption = Space(1)
 
-		Dim dgncCostiOrariGrid As New List(Of Configurazioni.MyDataGridNumericColumn)
-
 		Dim dgncCostiOrari As New List(Of Configurazioni.MyDataGridNumericColumn)
 		Dim dgncRicaviOrari As New List(Of Configurazioni.MyDataGridNumericColumn)
 		For Each OrarioConfigurato As Configurazioni.OrarioConfigurazioneClass In Me.OrariConfiguratiInArchivio
@@ -325,9 +323,6 @@ Public Class CostiRicavi
 			.Columns.Add(Me.gridGestione_colCommessaID)
 			.Columns.Add(Me.gridGestione_colCommessa)
 
-			For Each dgncCostoOrario As Configurazioni.MyDataGridNumericColumn In dgncCostiOrariGrid
-				.Columns.Add(dgncCostoOrario)
-			Next
 			For Each dgncCostoOrario As Configurazioni.MyDataGridNumericColumn In dgncCostiOrari
 				.Columns.Add(dgncCostoOrario)
 				' Schedule splits show only their two narrow columns, so their horizontal scroll
