@@ -1775,11 +1775,18 @@ Public Class Anagrafica
     End Sub
 
     ''' <summary>
+    ''' Clears the displayed picture and releases its image, and with it the file it was read from.
+    ''' </summary>
+    Private Sub TogliFotoMostrata()
+        If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
+        picFoto.Image = Nothing
+    End Sub
+
+    ''' <summary>
     ''' Clears the displayed picture and the stored file name, so that SALVA saves no photo.
     ''' </summary>
     Private Sub btnNoFoto_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNoFoto.Click
-        If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-        picFoto.Image = Nothing
+        TogliFotoMostrata()
         txtFoto.Text = String.Empty
         bModifica = True
     End Sub
@@ -2012,8 +2019,7 @@ Public Class Anagrafica
                 OrariResiduiList.Clear()
                 AllegatiList.Clear()
                 txtCodice.Text = String.Empty
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 txtCognome.Focus()
                 bModifica = False
                 Me.Cursor = Cursors.Default
@@ -2264,8 +2270,7 @@ Public Class Anagrafica
                 ' for a new record.
                 If txtCodice.Text.Length > 0 Then
                     ConfigurazioniSoftware.AzzeraForm(Me)
-                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                    picFoto.Image = Nothing
+                    TogliFotoMostrata()
                     ConfigurazioniSoftware.RiempiForm(Me, RowDipendente)
                     If (txtFoto.Text.Trim.Length > 0) AndAlso FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text) Then picFoto.Image = System.Drawing.Image.FromFile(ConfigurazioniSoftware.PercorsoFilesFoto & txtFoto.Text)
                     If txtCodice.Text.Length > 0 Then
@@ -2275,8 +2280,7 @@ Public Class Anagrafica
 
                 Else
                     ConfigurazioniSoftware.AzzeraForm(Me)
-                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                    picFoto.Image = Nothing
+                    TogliFotoMostrata()
                     AllegatiList.Clear()
                     AggiornaGrid()
                     txtCodice.Text = String.Empty
@@ -2303,8 +2307,7 @@ Public Class Anagrafica
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 OrariResiduiList.Clear()
                 AllegatiList.Clear()
                 bModifica = False
@@ -2317,8 +2320,7 @@ Public Class Anagrafica
                 If GestioneDipendenti.dtArchivio.Rows.Count = 0 OrElse (bModifica AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(107) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(108), ConfigurazioniSoftware.DescrizioniInLingua.Item(109), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No) Then Exit Sub
                 Me.Cursor = Cursors.WaitCursor
                 ConfigurazioniSoftware.AzzeraForm(Me)
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 ' Selecting in the hidden combo yields the code, from which RowDipendente is
                 ' fetched and loaded. The photo is loaded only when a name is stored and the file
                 ' exists.
@@ -2343,8 +2345,7 @@ Public Class Anagrafica
                 ' lands on Indice − 1, so index 4 goes to 3.
                 Dim Indice As Integer = cmbDipendentiMuovi.SelectedIndex
                 ConfigurazioniSoftware.AzzeraForm(Me)
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 cmbDipendentiMuovi.SelectedIndex = 0
                 cmbDipendentiMuovi.SelectedIndex = Indice - 1
                 RowDipendente = GestioneDipendenti.GetDipendenteRow(DirectCast(cmbDipendentiMuovi.SelectedValue, Integer))
@@ -2367,8 +2368,7 @@ Public Class Anagrafica
                 ' Same pattern as PRECEDENTE in the other direction: index 4 goes to 5.
                 Dim Indice As Integer = cmbDipendentiMuovi.SelectedIndex
                 ConfigurazioniSoftware.AzzeraForm(Me)
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 cmbDipendentiMuovi.SelectedIndex = 0
                 cmbDipendentiMuovi.SelectedIndex = Indice + 1
                 RowDipendente = GestioneDipendenti.GetDipendenteRow(DirectCast(cmbDipendentiMuovi.SelectedValue, Integer))
@@ -2387,8 +2387,7 @@ Public Class Anagrafica
                 If GestioneDipendenti.dtArchivio.Rows.Count = 0 OrElse (bModifica AndAlso MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(107) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(108), ConfigurazioniSoftware.DescrizioniInLingua.Item(109), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No) Then Exit Sub
                 Me.Cursor = Cursors.WaitCursor
                 ConfigurazioniSoftware.AzzeraForm(Me)
-                If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                picFoto.Image = Nothing
+                TogliFotoMostrata()
                 ' Jumps to the combo's last item; the rest mirrors PRIMO.
                 cmbDipendentiMuovi.SelectedIndex = cmbDipendentiMuovi.Items.Count - 1
                 RowDipendente = GestioneDipendenti.GetDipendenteRow(DirectCast(cmbDipendentiMuovi.SelectedValue, Integer))
@@ -2447,8 +2446,7 @@ Public Class Anagrafica
                     RowDipendente = .RowDipendente
                     ConfigurazioniSoftware.AzzeraForm(Me)
                     txtCodice.Text = String.Empty
-                    If picFoto.Image IsNot Nothing Then picFoto.Image.Dispose()
-                    picFoto.Image = Nothing
+                    TogliFotoMostrata()
                     ' The returned row may be Nothing; then the form stays cleared and no grids or
                     ' attachments are loaded.
                     If Not RowDipendente Is Nothing Then
